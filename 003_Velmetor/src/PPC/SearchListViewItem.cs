@@ -1,0 +1,21 @@
+using System.Windows.Forms;
+using PelnolorLib.WindowsLive;
+
+namespace Velmetor.PPC
+{
+	/// <summary>
+	/// List row that keeps its search Result; null marks a message row.
+	/// </summary>
+	public class SearchListViewItem : ListViewItem
+	{
+		public Result Result = null;
+ 
+		public SearchListViewItem(string s, Result r) : base(s)
+		{
+			Result = r;
+		}
+
+		
+
+	}
+}
