@@ -3,7 +3,7 @@ Public Class Help
     ''' Hold the folder of this assembly, where the HTML guide is expected.
     ''' </summary>
     Public CurDir As String = System.IO.Path.GetDirectoryName _
-          (System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase)
+          (New Uri(System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase).LocalPath)
 
     Private Sub MenuItem1_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles MenuItem1.Click
         Hide()
