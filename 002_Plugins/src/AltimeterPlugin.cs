@@ -1,7 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.Windows.Forms;
-using MexensLib.PluginLib;
+using PelnolorLib.PluginLib;
 using BST_GetAltitudeLib;
 
 namespace Plugins
