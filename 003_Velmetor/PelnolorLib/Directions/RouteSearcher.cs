@@ -52,8 +52,7 @@ namespace PelnolorLib.Directions
 				d.Instruction = e.InnerText;
 				d.Distance = double.Parse(e.GetAttribute("distance"), Invariant);
 				d.Towards = e.GetAttribute("towards");
-				d.Latitude = double.Parse(e.GetAttribute("lat"), Invariant);
-				d.Longitude = double.Parse(e.GetAttribute("lon"), Invariant);
+				d.Location = new Location(double.Parse(e.GetAttribute("lon"), Invariant), double.Parse(e.GetAttribute("lat"), Invariant), 0);
 				r.Directions.Add(d);
 			}
 			route = r;
