@@ -24,7 +24,7 @@ Public Class Form1
         End If
     End Sub
 
-    Private Sub CheckBox2_CheckStateChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CheckBox2.CheckStateChanged
+    Private Sub CheckBox2_CheckStateChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CheckBox2.CheckedChanged
         ' Checked turns joint stereo off and raises both bit pools from 30 to 50. The two bit pool
         ' values are kept equal in either state.
         If CheckBox2.Checked = True Then
@@ -39,7 +39,7 @@ Public Class Form1
         End If
     End Sub
 
-    Private Sub CheckBox3_CheckStateChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CheckBox3.CheckStateChanged
+    Private Sub CheckBox3_CheckStateChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CheckBox3.CheckedChanged
         If CheckBox3.Checked = True Then
             Registry.SetValue("HKEY_LOCAL_MACHINE\Drivers\BuiltIn\AllLEDMgr", "Index", 1, RegistryValueKind.DWord)
         Else
@@ -47,7 +47,7 @@ Public Class Form1
         End If
     End Sub
 
-    Private Sub CheckBox1_CheckStateChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CheckBox1.CheckStateChanged
+    Private Sub CheckBox1_CheckStateChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CheckBox1.CheckedChanged
         If CheckBox1.Checked = True Then
             Registry.SetValue("HKEY_LOCAL_MACHINE\Software\Microsoft\Inbox\Settings", "SMSNoSentMsg", 1, RegistryValueKind.DWord)
         Else
@@ -187,7 +187,7 @@ Public Class Form1
         Help.Show()
     End Sub
 
-    Private Sub CheckBox4_CheckStateChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CheckBox4.CheckStateChanged
+    Private Sub CheckBox4_CheckStateChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CheckBox4.CheckedChanged
         If CheckBox4.Checked = True Then
             Registry.SetValue("HKEY_LOCAL_MACHINE\Software\Microsoft\Shell", "ShowTitleBarClock", 1, RegistryValueKind.DWord)
         Else
@@ -195,7 +195,7 @@ Public Class Form1
         End If
     End Sub
 
-    Private Sub CheckBox5_CheckStateChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CheckBox5.CheckStateChanged
+    Private Sub CheckBox5_CheckStateChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CheckBox5.CheckedChanged
         If CheckBox5.Checked = True Then
             Registry.SetValue("HKEY_LOCAL_MACHINE\Software\Microsoft\Internet Explorer\Navigation", "4-Way Nave", 0, RegistryValueKind.DWord)
         Else
@@ -240,7 +240,7 @@ Public Class Form1
         Registry.SetValue("HKEY_LOCAL_MACHINE\System\State\Phone", "Current Operator Name", TextBox5.Text, RegistryValueKind.String)
     End Sub
 
-    Private Sub CheckBox6_CheckStateChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CheckBox6.CheckStateChanged
+    Private Sub CheckBox6_CheckStateChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CheckBox6.CheckedChanged
         If CheckBox6.Checked = True Then
             Registry.SetValue("HKEY_LOCAL_MACHINE\SOFTWARE\OEM\VIB", "STRENGTH_LOW", 1, RegistryValueKind.DWord)
         Else
@@ -248,7 +248,7 @@ Public Class Form1
         End If
     End Sub
 
-    Private Sub CheckBox7_CheckStateChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CheckBox7.CheckStateChanged
+    Private Sub CheckBox7_CheckStateChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CheckBox7.CheckedChanged
         If CheckBox7.Checked = True Then
             Registry.SetValue("HKEY_LOCAL_MACHINE\ControlPanel\Phone", "Flags2", 16, RegistryValueKind.DWord)
         Else
