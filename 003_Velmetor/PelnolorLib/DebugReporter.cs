@@ -1,0 +1,73 @@
+using System;
+using System.Collections;
+using System.Threading;
+
+namespace PelnolorLib
+{
+	/// <summary>
+	/// Uploads a location debug report (a scan and the true position) in the background. Each
+	/// Start ends in exactly one of Completed, Failed or Cancelled, raised on the UI thread.
+	/// Reusable: SetDebugInfo and Start again for the next report.
+	/// </summary>
+	public class DebugReporter
+	{
+		public event EventHandler Completed;
+		public event EventHandler Cancelled;
+		public event ThreadExceptionEventHandler Failed;
+
+		private readonly VelmetorAPI api;
+		private Hashtable scan;
+		private Location trueLocation;
+		private volatile bool cancelRequested;
+		private Thread thread;
+
+		public DebugReporter(VelmetorAPI api)
+		{
+			this.api = api;
+		}
+
+		/// <summary>The merged cell and access-point scan and where the user really is.</summary>
+		public void SetDebugInfo(Hashtable scan, Location trueLocation)
+		{
+			this.scan = scan;
+			this.trueLocation = trueLocation;
+		}
+
+		public void Start()
+		{
+			cancelRequested = false;
+			thread = new Thread(new ThreadStart(Run));
+			thread.IsBackground = true;
+			thread.Start();
+		}
+
+		public void Cancel()
+		{
+			cancelRequested = true;
+		}
+
+		private void Run()
+		{
+			try
+			{
+				Upload(scan, trueLocation);
+				if (cancelRequested)
+					api.OnUIThread(Cancelled, false, this, EventArgs.Empty);
+				else
+					api.OnUIThread(Completed, false, this, EventArgs.Empty);
+			}
+			catch (Exception e)
+			{
+				api.OnUIThread(Failed, false, this, new ThreadExceptionEventArgs(e));
+			}
+		}
+
+		/// <summary>Sends the report to the server.</summary>
+		private void Upload(Hashtable scan, Location trueLocation)
+		{
+			if (api.Settings.WorkOffline)
+				throw new VelmetorAPIException("Working offline");
+			throw new VelmetorAPIException("debug reports are not available");
+		}
+	}
+}

@@ -1,0 +1,68 @@
+using System;
+using System.IO.Ports;
+
+namespace NmeaParser
+{
+	/// <summary>Finds the serial port a GPS receiver talks NMEA on.</summary>
+	public class PortFinder
+	{
+		public delegate void TryingPortEventHandler(string portName, int num);
+
+		/// <summary>Raised (on the searching thread) before each port is tried.</summary>
+		public event TryingPortEventHandler OnTryingPort;
+
+		/// <summary>The highest port number tried.</summary>
+		public const int MaxPort = 10;
+		private const int ListenTime = 2000;
+
+		/// <summary>
+		/// Tries COM1: .. COM10: (Bluetooth port digits first) and returns the number of the
+		/// first that sends NMEA sentences, or -1. Blocks while it listens.
+		/// </summary>
+		public int GetPort(string bluetoothPorts)
+		{
+			System.Collections.ArrayList order = new System.Collections.ArrayList();
+			foreach (char c in bluetoothPorts)
+			{
+				if (char.IsDigit(c))
+					order.Add(c == '0' ? 10 : c - '0');
+			}
+			for (int n = 1; n <= MaxPort; n++)
+			{
+				if (!order.Contains(n))
+					order.Add(n);
+			}
+			for (int i = 0; i < order.Count; i++)
+			{
+				int port = (int)order[i];
+				if (OnTryingPort != null)
+					OnTryingPort("COM" + port + ":", i + 1);
+				if (SpeaksNmea("COM" + port))
+					return port;
+			}
+			return -1;
+		}
+
+		private static bool SpeaksNmea(string portName)
+		{
+			try
+			{
+				using (SerialPort sp = new SerialPort(portName, 4800))
+				{
+					sp.ReadTimeout = ListenTime;
+					sp.Open();
+					DateTime end = DateTime.Now.AddMilliseconds(ListenTime);
+					while (DateTime.Now < end)
+					{
+						if (sp.ReadLine().StartsWith("$GP"))
+							return true;
+					}
+				}
+			}
+			catch (Exception)
+			{
+			}
+			return false;
+		}
+	}
+}

@@ -1,0 +1,96 @@
+using System;
+using System.Threading;
+using PelnolorLib.Helpers;
+
+namespace PelnolorLib
+{
+	/// <summary>
+	/// The engine: positioning from GPS, Wi-Fi and cells (VelmetorAPI.Positioning.cs), the server
+	/// services (VelmetorAPI.Server.cs) and the plug-in (VelmetorAPI.Plugin.cs). Created once, on
+	/// the UI thread; events that the UI needs on its own thread are raised there.
+	/// </summary>
+	public partial class VelmetorAPI
+	{
+		public static readonly ProgramVersion THIS_VERSION = new ProgramVersion(2, 0, 0);
+
+		private static bool platformKnown;
+		private static Platform platform;
+
+		private readonly VelmetorAPISettings settings;
+		private readonly Mode mode;
+		/// <summary>The UI thread's context (null when created off a UI thread).</summary>
+		private readonly SynchronizationContext uiContext;
+		private readonly Thread uiThread;
+
+		public VelmetorAPI(VelmetorAPISettings settings, Mode mode)
+		{
+			this.settings = settings;
+			this.mode = mode;
+			uiThread = Thread.CurrentThread;
+			uiContext = SynchronizationContext.Current;
+			debugReporter = new DebugReporter(this);
+			OnCreated();
+		}
+
+		/// <summary>Hook for the other parts of the class, run at the end of the constructor.</summary>
+		partial void OnCreated();
+
+		/// <summary>The device the program runs on, as the device reports it.</summary>
+		public static Platform Platform
+		{
+			get
+			{
+				if (!platformKnown)
+				{
+					platform = Native.GetPlatformType() == "SmartPhone" ? Platform.SmartPhone : Platform.PocketPC;
+					platformKnown = true;
+				}
+				return platform;
+			}
+		}
+
+		public VelmetorAPISettings Settings
+		{
+			get { return settings; }
+		}
+
+		public ProgramVersion ProgramVersion
+		{
+			get { return THIS_VERSION; }
+		}
+
+		public string AboutVelmetor
+		{
+			get
+			{
+				return "Velmetor\r\nVersion " + THIS_VERSION + "\r\n\r\n© 2010 Velmetor, Inc.\r\n\r\n"
+					+ (settings.User == "" ? "No account set up" : "Account: " + settings.User);
+			}
+		}
+
+		/// <summary>Stops positioning and any sync. Returns false to keep the program running.</summary>
+		public bool Close()
+		{
+			Stop();
+			CancelSync();
+			Native.PreventDeviceSleep = false;
+			return true;
+		}
+
+		/// <summary>
+		/// Runs the handler on the UI thread: inline when already there or when there is no UI
+		/// context; otherwise waits for it (wait) or queues it.
+		/// </summary>
+		internal void OnUIThread(Delegate handler, bool wait, params object[] args)
+		{
+			if (handler == null)
+				return;
+			if (uiContext == null || Thread.CurrentThread == uiThread)
+				handler.DynamicInvoke(args);
+			else if (wait)
+				uiContext.Send(delegate { handler.DynamicInvoke(args); }, null);
+			else
+				uiContext.Post(delegate { handler.DynamicInvoke(args); }, null);
+		}
+	}
+}
