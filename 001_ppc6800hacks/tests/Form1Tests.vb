@@ -181,7 +181,7 @@ Public Class Form1Tests
             Assert.IsFalse(File.Exists(Path.Combine(dir, "browser.log")))
             Assert.AreEqual(prompt, Answer(Options(1), "Yes"))
             For i = 1 To 50
-                If File.Exists(Path.Combine(dir, "browser.log")) Then Exit For
+                If File.Exists(Path.Combine(dir, "browser.log")) AndAlso File.ReadAllText(Path.Combine(dir, "browser.log")).EndsWith(vbLf) Then Exit For
                 Threading.Thread.Sleep(100)
             Next
             Assert.AreEqual("http://www.welrirel.com/" & vbLf, File.ReadAllText(Path.Combine(dir, "browser.log")))
