@@ -22,7 +22,7 @@ using OpenNETCF.Win32;
 using OpenNETCF.Win32.Notify;
 using OpenNETCF.WindowsCE.Forms;
 
-using MexensLib;
+using PelnolorLib;
 using Velmetor.PPC;
 
 using Timer = System.Windows.Forms.Timer;
@@ -47,7 +47,7 @@ namespace Velmetor
 		private Timer ledTimer;
 
 		private VelmetorAPI velmetorAPI;
-		private MexensLib.Helpers.ControlInvoker controlInvoker;
+		private PelnolorLib.Helpers.ControlInvoker controlInvoker;
 
 		private bool reduceFunctionality = true;	//Do we reduce functionality to keep consistancy with other Velmetor releases?
 		private NotifyIcon notifyIcon = new NotifyIcon();
@@ -65,13 +65,13 @@ namespace Velmetor
 		private PictureBox failedPictureBox;
 		private Label lastLocationLabel;
 		private Label trackerStatusLabel;
-		private MexensLib.UI.GlassProgressBar glassProgressBar1;
-		private MexensLib.Helpers.AnimationControl animationControl1;
+		private PelnolorLib.UI.GlassProgressBar glassProgressBar1;
+		private PelnolorLib.Helpers.AnimationControl animationControl1;
 		private SearchForm searchForm;
 		private Label statusBar;
 		private Panel animationPanel;
 
-		MexensLib.ActiveType prevActive = MexensLib.ActiveType.None;
+		PelnolorLib.ActiveType prevActive = PelnolorLib.ActiveType.None;
 
 		static readonly string appname = "Velmetor";
 
@@ -136,7 +136,7 @@ namespace Velmetor
 			// Only on SmartPhone, and only when the trust level is anything other than 2, is the
 			// user offered the certificate download.
 			if (VelmetorAPI.Platform == Platform.SmartPhone &&
-				MexensLib.Helpers.Native.CeGetCurrentTrust() != 2)
+				PelnolorLib.Helpers.Native.CeGetCurrentTrust() != 2)
 			{
 				DialogResult res = 
 					MessageBox.Show(
@@ -162,7 +162,7 @@ namespace Velmetor
 			Initialise();
 		}
 
-		private MexensLib.ProgramVersion pver
+		private PelnolorLib.ProgramVersion pver
 		{
 			get {return velmetorAPI.ProgramVersion;}
 		}
@@ -255,13 +255,13 @@ namespace Velmetor
 				// On devices without Bluetooth support, false is always passed, which enables the
 				// item.
 				controlInvoker.Invoke(
-					new MexensLib.Helpers.MethodCallInvoker(invokeToggleBluetoothGPSButton),
+					new PelnolorLib.Helpers.MethodCallInvoker(invokeToggleBluetoothGPSButton),
 					new Object[] {available});
 			}
 			else
 			{
 				controlInvoker.Invoke(
-					new MexensLib.Helpers.MethodCallInvoker(invokeToggleBluetoothGPSButton),
+					new PelnolorLib.Helpers.MethodCallInvoker(invokeToggleBluetoothGPSButton),
 					new Object[] {false});
 			}
 		}
@@ -321,10 +321,10 @@ namespace Velmetor
 		{
 			// A GPS intermediate driver that looks in use takes priority, and its port and baud
 			// rate are copied. Bluetooth selection is offered only when it is not in use.
-			if (MexensLib.Helpers.GPSIntermediateDriver.LooksInUse)
+			if (PelnolorLib.Helpers.GPSIntermediateDriver.LooksInUse)
 			{
-				velmetorAPI.Settings.GPSPort = MexensLib.Helpers.GPSIntermediateDriver.ApplicationPort;
-				velmetorAPI.Settings.BaudRate = MexensLib.Helpers.GPSIntermediateDriver.Baud.ToString();
+				velmetorAPI.Settings.GPSPort = PelnolorLib.Helpers.GPSIntermediateDriver.ApplicationPort;
+				velmetorAPI.Settings.BaudRate = PelnolorLib.Helpers.GPSIntermediateDriver.Baud.ToString();
 				velmetorAPI.Settings.Save();
 			}
 			else if (BluetoothRadio.IsSupported)            // bluetooth device configuration
@@ -421,7 +421,7 @@ namespace Velmetor
 			// The invoker is bound to the current thread, which is the UI thread because
 			// PostWarmup is reached through Invoke. API callbacks use it to marshal work onto this
 			// thread.
-			controlInvoker = new MexensLib.Helpers.ControlInvoker(this, System.Threading.Thread.CurrentThread);
+			controlInvoker = new PelnolorLib.Helpers.ControlInvoker(this, System.Threading.Thread.CurrentThread);
 
 			if (!BluetoothRadio.IsSupported)
 				toolsMenu.MenuItems.Remove(bluetoothGPSMenuItem);
@@ -440,7 +440,7 @@ namespace Velmetor
 
 			if (VelmetorAPI.Platform == Platform.SmartPhone)
 			{
-				MexensLib.Helpers.Tools.SetFontsSP(this);
+				PelnolorLib.Helpers.Tools.SetFontsSP(this);
 				toolsMenu.MenuItems.Remove(optionsPPCMenuItem);
 			}
 
@@ -458,7 +458,7 @@ namespace Velmetor
 			else
 				cancelWakeUp();
 
-			MexensLib.Helpers.Native.PreventDeviceSleep = velmetorAPI.Settings.PreventDeviceSuspend;
+			PelnolorLib.Helpers.Native.PreventDeviceSleep = velmetorAPI.Settings.PreventDeviceSuspend;
 
 			mapForm = new MapForm(this, velmetorAPI);
 			if (VelmetorAPI.Platform == Platform.SmartPhone)
@@ -481,13 +481,13 @@ namespace Velmetor
 			//Power configuration
 			if (velmetorAPI.Settings.WiFiPowerSaving)
 			{
-				MexensLib.Global.HTCSmartphoneWiFiAutoOffEnabled = false;
-				if (MexensLib.Global.SupportsPPCWiFiAutoOff)
+				PelnolorLib.Global.HTCSmartphoneWiFiAutoOffEnabled = false;
+				if (PelnolorLib.Global.SupportsPPCWiFiAutoOff)
 				{
 					// The device's previous auto-off setting is remembered so exitMenuItem_Click
 					// can put it back on the way out.
-					ppcWiFiAutoOff = MexensLib.Global.PPCWiFiAutoOff;
-					MexensLib.Global.PPCWiFiAutoOff = false;
+					ppcWiFiAutoOff = PelnolorLib.Global.PPCWiFiAutoOff;
+					PelnolorLib.Global.PPCWiFiAutoOff = false;
 				}
 			}
 
@@ -598,7 +598,7 @@ namespace Velmetor
 			}
 			
 			// Do start check
-			if (System.DateTime.Now >= Settings.NextVersionCheckDate && MexensLib.Helpers.Tools.InternetConnectionAlreadyAvailable())
+			if (System.DateTime.Now >= Settings.NextVersionCheckDate && PelnolorLib.Helpers.Tools.InternetConnectionAlreadyAvailable())
 			{
 				// The flag is set before the check starts so the retry timer stops even if the
 				// check later fails.
@@ -632,7 +632,7 @@ namespace Velmetor
 		{
 			if (currUpdateSearchWorker == null)
 			{
-				controlInvoker.Invoke(new MexensLib.Helpers.MethodCallInvoker(this.invokeChangeStatus), new Object[] { "Checking for update" });
+				controlInvoker.Invoke(new PelnolorLib.Helpers.MethodCallInvoker(this.invokeChangeStatus), new Object[] { "Checking for update" });
 
 				currUpdateSearchWorker = new UpdateSearchWorker(this,
 					DashForm.startDir + "\\Velmetor.exe");
@@ -658,7 +658,7 @@ namespace Velmetor
 				MessageBox.Show("Error checking for new version, is an Internet connection active? " + e.Exception.Message);
 			}
 
-			controlInvoker.Invoke(new MexensLib.Helpers.MethodCallInvoker(this.invokeChangeStatus), new Object[] { "Update check failed" });
+			controlInvoker.Invoke(new PelnolorLib.Helpers.MethodCallInvoker(this.invokeChangeStatus), new Object[] { "Update check failed" });
 			resetUpdateCheck();
 		}
 
@@ -670,7 +670,7 @@ namespace Velmetor
 
 			if (currUpdateSearchWorker.UpdateAvailable)
 			{
-				controlInvoker.Invoke(new MexensLib.Helpers.MethodCallInvoker(this.invokeChangeStatus), new Object[] { "Update available" });
+				controlInvoker.Invoke(new PelnolorLib.Helpers.MethodCallInvoker(this.invokeChangeStatus), new Object[] { "Update available" });
 
 				nvuf = new NewVersionUpdateForm(currUpdateSearchWorker.Size);
 				nvuf.Closed += new EventHandler(nvuf_Closed);
@@ -684,7 +684,7 @@ namespace Velmetor
 					MessageBox.Show("You currently have the latest version of Velmetor installed.");
 				}
 
-				controlInvoker.Invoke(new MexensLib.Helpers.MethodCallInvoker(this.invokeChangeStatus), new Object[] { "Running latest version" });
+				controlInvoker.Invoke(new PelnolorLib.Helpers.MethodCallInvoker(this.invokeChangeStatus), new Object[] { "Running latest version" });
 				resetUpdateCheck();
 			}
 		}
@@ -708,7 +708,7 @@ namespace Velmetor
 
 		private void currUpdateSearchWorker_Cancelled(object sender, EventArgs e)
 		{
-			controlInvoker.Invoke(new MexensLib.Helpers.MethodCallInvoker(this.invokeChangeStatus), new Object[] { "Update check cancelled" });
+			controlInvoker.Invoke(new PelnolorLib.Helpers.MethodCallInvoker(this.invokeChangeStatus), new Object[] { "Update check cancelled" });
 
 			resetUpdateCheck();
 		}
@@ -811,7 +811,7 @@ namespace Velmetor
 			velmetorAPI.ProcessAuthenticationGUIHelper(response);
 		}
 
-		private void velmetorAPI_LocationUpdated(MexensLib.Location loc)
+		private void velmetorAPI_LocationUpdated(PelnolorLib.Location loc)
 		{
 			if (loc.IsValid)
 			{
@@ -898,10 +898,10 @@ namespace Velmetor
             this.ledTimer = new System.Windows.Forms.Timer();
             this.statusBar = new System.Windows.Forms.Label();
             this.animationPanel = new System.Windows.Forms.Panel();
-            this.animationControl1 = new MexensLib.Helpers.AnimationControl();
+            this.animationControl1 = new PelnolorLib.Helpers.AnimationControl();
             this.label1 = new System.Windows.Forms.Label();
             this.statusButton = new URLButton();
-            this.glassProgressBar1 = new MexensLib.UI.GlassProgressBar();
+            this.glassProgressBar1 = new PelnolorLib.UI.GlassProgressBar();
             this.animationPanel.SuspendLayout();
             this.SuspendLayout();
             // 
@@ -1317,8 +1317,8 @@ namespace Velmetor
 				settings.Save();
 				// The device's Wi-Fi auto-off setting follows WiFiPowerSaving after every power
 				// mode change.
-				if (MexensLib.Global.SupportsPPCWiFiAutoOff)
-					MexensLib.Global.PPCWiFiAutoOff = settings.WiFiPowerSaving;
+				if (PelnolorLib.Global.SupportsPPCWiFiAutoOff)
+					PelnolorLib.Global.PPCWiFiAutoOff = settings.WiFiPowerSaving;
 			}
 		}
 		#endregion setup interface
@@ -1374,7 +1374,7 @@ namespace Velmetor
 			{
 				Settings.LastSync = System.DateTime.Now;
 
-				velmetorAPI.BeginSync(MexensLib.BPlusWiFiDatabase.GetAccessPointLocationFileName());
+				velmetorAPI.BeginSync(PelnolorLib.BPlusWiFiDatabase.GetAccessPointLocationFileName());
 				syncMenuItem.Text = "Cancel Sync";
 				glassProgressBar1.Visible = true;
 				statusBar.Visible = false;
@@ -1390,26 +1390,26 @@ namespace Velmetor
 			}
 		}
 
-		private Image ChooseImage(MexensLib.ActiveType a)
+		private Image ChooseImage(PelnolorLib.ActiveType a)
 		{
 			ArrayList available = velmetorAPI.AvailableOnDevice;
 			switch (a)
 			{
 			
-				case MexensLib.ActiveType.GPS:
+				case PelnolorLib.ActiveType.GPS:
 					// An LED already showing the error image keeps it rather than being turned
 					// green or off.
 					if (gpsLED.Image == ERROR_LED_IMAGE)
 						return ERROR_LED_IMAGE;
-					if (available.Contains(MexensLib.ActiveType.GPS))
+					if (available.Contains(PelnolorLib.ActiveType.GPS))
 						return GREEN_LED_IMAGE;
 					else
 						return LED_IMAGE;
 				
-				case MexensLib.ActiveType.WiFi:
+				case PelnolorLib.ActiveType.WiFi:
 					if (wifiLED.Image == ERROR_LED_IMAGE)
 						return ERROR_LED_IMAGE;
-					if (available.Contains(MexensLib.ActiveType.WiFi))
+					if (available.Contains(PelnolorLib.ActiveType.WiFi))
 					{
 						if (velmetorAPI.Settings.WiFiPowerSaving)
 							return ORANGE_LED_IMAGE;
@@ -1419,10 +1419,10 @@ namespace Velmetor
 					else
 						return LED_IMAGE;
 				
-				case MexensLib.ActiveType.GSM:
+				case PelnolorLib.ActiveType.GSM:
 					if (gsmLED.Image == ERROR_LED_IMAGE)
 						return ERROR_LED_IMAGE;
-					if (available.Contains(MexensLib.ActiveType.GSM))
+					if (available.Contains(PelnolorLib.ActiveType.GSM))
 						return GREEN_LED_IMAGE;
 					else
 						return LED_IMAGE;
@@ -1430,20 +1430,20 @@ namespace Velmetor
 			return null;			
 		}
 
-		private PictureBox GetPictureBox(MexensLib.ActiveType a)
+		private PictureBox GetPictureBox(PelnolorLib.ActiveType a)
 		{
 			switch (a)
 			{
 			
-				case MexensLib.ActiveType.GPS:
+				case PelnolorLib.ActiveType.GPS:
 					return gpsLED;
 				
-				case MexensLib.ActiveType.WiFi:
+				case PelnolorLib.ActiveType.WiFi:
 					return wifiLED;
 				
-				case MexensLib.ActiveType.GSM:
+				case PelnolorLib.ActiveType.GSM:
 				// Database activity has no LED of its own and flashes the phone LED instead.
-				case MexensLib.ActiveType.Database:
+				case PelnolorLib.ActiveType.Database:
 					return gsmLED;
 			}
 			return null;
@@ -1478,19 +1478,19 @@ namespace Velmetor
 
 			ArrayList available = velmetorAPI.AvailableOnDevice;
 
-			if (available.Contains(MexensLib.ActiveType.WiFiScanning))
+			if (available.Contains(PelnolorLib.ActiveType.WiFiScanning))
 				wifiLED.Image = ORANGE_LED_IMAGE;
-			else if (available.Contains(MexensLib.ActiveType.WiFi))
+			else if (available.Contains(PelnolorLib.ActiveType.WiFi))
 				wifiLED.Image = GREEN_LED_IMAGE;
 			else
 				wifiLED.Image = LED_IMAGE;
 
-			if (available.Contains(MexensLib.ActiveType.GSM))
+			if (available.Contains(PelnolorLib.ActiveType.GSM))
 				gsmLED.Image = GREEN_LED_IMAGE;
 			else
 				gsmLED.Image = LED_IMAGE;
 
-			if (available.Contains(MexensLib.ActiveType.GPS))
+			if (available.Contains(PelnolorLib.ActiveType.GPS))
 				gpsLED.Image = GREEN_LED_IMAGE;
 			else
 				gpsLED.Image = LED_IMAGE;
@@ -1507,11 +1507,11 @@ namespace Velmetor
 		{
 			ResetLEDs();
 
-			MexensLib.ActiveType prev = prevActive;
+			PelnolorLib.ActiveType prev = prevActive;
 
 			// When the active source changes, the LED of the previous source is restored from
 			// ChooseImage and the flash phase starts again.
-			if (velmetorAPI.CurrentActive != prev && prev != MexensLib.ActiveType.None)
+			if (velmetorAPI.CurrentActive != prev && prev != PelnolorLib.ActiveType.None)
 			{
 				PictureBox lastChangedLED = GetPictureBox(prev);
 				lastChangedLED.Image = ChooseImage(prev);
@@ -1520,11 +1520,11 @@ namespace Velmetor
 
 			statusBar.Text = statusText;
 
-			if (velmetorAPI.CurrentActive != MexensLib.ActiveType.None)
+			if (velmetorAPI.CurrentActive != PelnolorLib.ActiveType.None)
 			{
 				PictureBox changedLED = GetPictureBox(velmetorAPI.CurrentActive);
 
-				if (velmetorAPI.CurrentActive == MexensLib.ActiveType.Database)
+				if (velmetorAPI.CurrentActive == PelnolorLib.ActiveType.Database)
 					changedLED.Image = ledFlash ? ORANGE_LED_IMAGE : GREEN_LED_IMAGE;
 				else
 					changedLED.Image = ledFlash ? LIGHT_GREEN_LED_IMAGE : GREEN_LED_IMAGE;
@@ -1537,7 +1537,7 @@ namespace Velmetor
 			prevActive = velmetorAPI.CurrentActive;
 
 			// The AP/cell count is shown once GPS has been active and stays visible from then on.
-			if (velmetorAPI.CurrentActive == MexensLib.ActiveType.GPS)
+			if (velmetorAPI.CurrentActive == PelnolorLib.ActiveType.GPS)
 				numAPsLabel.Visible = true;
 
 			if (numAPsLabel.Visible)
@@ -1581,14 +1581,14 @@ namespace Velmetor
 			statusText = message;
 
 			controlInvoker.BeginInvoke(
-				new MexensLib.Helpers.MethodCallInvoker(this.invokeChangeStatus),
+				new PelnolorLib.Helpers.MethodCallInvoker(this.invokeChangeStatus),
 				new Object[] { message, buttoncaption, buttonurl });
 		}
 
 		public void UpdateChangeStatus(string message)
 		{
 			controlInvoker.BeginInvoke(
-				new MexensLib.Helpers.MethodCallInvoker(this.invokeChangeStatus),
+				new PelnolorLib.Helpers.MethodCallInvoker(this.invokeChangeStatus),
 				new Object[] { message });
 		}
 		private void invokeChangeStatus(Object[] obj)
@@ -1627,7 +1627,7 @@ namespace Velmetor
 		{
 			try
 			{
-				controlInvoker.Invoke(new MexensLib.Helpers.MethodCallInvoker(this.updateProgressLabel),
+				controlInvoker.Invoke(new PelnolorLib.Helpers.MethodCallInvoker(this.updateProgressLabel),
 					new Object[] { message });
 			}
 			catch (ObjectDisposedException)
@@ -1680,16 +1680,16 @@ namespace Velmetor
 			Process.Start(respevent.Response);
 		}
 		
-		private void velmetorAPI_BuddiesFound(MexensLib.BusinessObjects.UserInfo[] uiArray)
+		private void velmetorAPI_BuddiesFound(PelnolorLib.BusinessObjects.UserInfo[] uiArray)
 		{
 			// The user array itself is passed as the invoker's argument array, so
 			// invokeBuddiesFound casts obj back to UserInfo[].
-			this.controlInvoker.Invoke(new MexensLib.Helpers.MethodCallInvoker(this.invokeBuddiesFound), uiArray);
+			this.controlInvoker.Invoke(new PelnolorLib.Helpers.MethodCallInvoker(this.invokeBuddiesFound), uiArray);
 		}
 
 		private void invokeBuddiesFound(Object[] obj)
 		{
-			MexensLib.BusinessObjects.UserInfo[] uiArray = obj as MexensLib.BusinessObjects.UserInfo[];
+			PelnolorLib.BusinessObjects.UserInfo[] uiArray = obj as PelnolorLib.BusinessObjects.UserInfo[];
 			mapForm.ShowBuddyResults(uiArray);
 		}
 
@@ -1706,7 +1706,7 @@ namespace Velmetor
 			{
 				if (this.InvokeRequired)
 				{
-					this.controlInvoker.Invoke(new MexensLib.Helpers.MethodCallInvoker(this.updateProgressBar), new Object[] { val });
+					this.controlInvoker.Invoke(new PelnolorLib.Helpers.MethodCallInvoker(this.updateProgressBar), new Object[] { val });
 				}
 				else
 				{
@@ -1937,8 +1937,8 @@ namespace Velmetor
 				cancelWakeUp();
 				if (mapForm != null)
 					mapForm.ReallyClose();
-				if (MexensLib.Global.SupportsPPCWiFiAutoOff)
-					MexensLib.Global.PPCWiFiAutoOff = ppcWiFiAutoOff;
+				if (PelnolorLib.Global.SupportsPPCWiFiAutoOff)
+					PelnolorLib.Global.PPCWiFiAutoOff = ppcWiFiAutoOff;
 				Close();
 			}
 		}
@@ -1961,15 +1961,15 @@ namespace Velmetor
 			// automatic start, both windows are hidden.
 			if (mapForm != null)
 				mapForm.Visible = false;
-			if (MexensLib.Helpers.Tools.FirstAppear)
+			if (PelnolorLib.Helpers.Tools.FirstAppear)
 			{
-				MexensLib.Helpers.Tools.FirstAppear = false;
+				PelnolorLib.Helpers.Tools.FirstAppear = false;
 				if (AUTOSTART_ARG)
 				{
 					// Stops the dash from being displayed
-					MexensLib.Helpers.Tools.HideWindow(HWND);
+					PelnolorLib.Helpers.Tools.HideWindow(HWND);
 					if (mapForm != null)
-						MexensLib.Helpers.Tools.HideWindow(mapForm.HWND);
+						PelnolorLib.Helpers.Tools.HideWindow(mapForm.HWND);
 				}
 			}
 
@@ -2116,7 +2116,7 @@ namespace Velmetor
 			// as already synced.
 			if (today.DayOfYear != Settings.LastSync.DayOfYear)
 			{
-				if (MexensLib.Helpers.Tools.InternetConnectionAlreadyAvailable())
+				if (PelnolorLib.Helpers.Tools.InternetConnectionAlreadyAvailable())
 				{
 					if (velmetorAPI.IsSyncNeeded())
 					{
@@ -2204,12 +2204,12 @@ namespace Velmetor
 
 		private void homePlugMenuItem_Click(object sender, EventArgs e)
 		{
-			MexensLib.Helpers.Tools.SetupHomePlug();
+			PelnolorLib.Helpers.Tools.SetupHomePlug();
 		}
 
 		private void removePlugMenuItem_Click(object sender, EventArgs e)
 		{
-			MexensLib.Helpers.Tools.RemoveHomePlug();
+			PelnolorLib.Helpers.Tools.RemoveHomePlug();
 		}
 
 		private void setupNotifyIcon()

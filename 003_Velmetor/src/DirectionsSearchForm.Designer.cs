@@ -3,9 +3,9 @@
 using System;
 using System.Windows.Forms;
 using System.Drawing;
-using MexensLib;
-using MexensLib.Directions;
-using MexensLib.Helpers;
+using PelnolorLib;
+using PelnolorLib.Directions;
+using PelnolorLib.Helpers;
 
 #endregion
 

@@ -8,7 +8,7 @@ using System.Globalization; using System.Threading;
 using System.Drawing;
 using System.Security.Cryptography;
 
-using MexensLib.Helpers;
+using PelnolorLib.Helpers;
 
 namespace Velmetor
 {	

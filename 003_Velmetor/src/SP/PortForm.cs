@@ -4,7 +4,7 @@ using System.Collections;
 using System.ComponentModel;
 using System.Windows.Forms;
 
-using MexensLib.Helpers;
+using PelnolorLib.Helpers;
 
 namespace Velmetor.SP
 {
@@ -28,10 +28,10 @@ namespace Velmetor.SP
 		private System.Windows.Forms.ComboBox gpsPortComboBox;
 		private System.Windows.Forms.MenuItem autoStartMenuItem;
 		private System.Windows.Forms.Label btDeviceLabel;
-		private MexensLib.LinkLabel btChooseLabel;
-		private MexensLib.VelmetorAPI api;
+		private PelnolorLib.LinkLabel btChooseLabel;
+		private PelnolorLib.VelmetorAPI api;
 
-		public PortForm(MexensLib.VelmetorAPI api)
+		public PortForm(PelnolorLib.VelmetorAPI api)
 		{
 			this.api = api;
 			InitializeComponent();
@@ -111,7 +111,7 @@ namespace Velmetor.SP
 			this.label2 = new System.Windows.Forms.Label();
 			this.gpsPortComboBox = new System.Windows.Forms.ComboBox();
 			this.btDeviceLabel = new System.Windows.Forms.Label();
-			this.btChooseLabel = new MexensLib.LinkLabel();
+			this.btChooseLabel = new PelnolorLib.LinkLabel();
 			this.SuspendLayout();
 			// 
 			// mainMenu1
@@ -332,7 +332,7 @@ namespace Velmetor.SP
 			autoStartMenuItem.Checked = !autoStartMenuItem.Checked;
 			Settings.AutoStart = autoStartMenuItem.Checked;
 			// Auto start is applied right away, unlike the API settings, which wait for Done.
-			MexensLib.Helpers.Tools.EnableHomePlug(autoStartMenuItem.Checked);
+			PelnolorLib.Helpers.Tools.EnableHomePlug(autoStartMenuItem.Checked);
 		}
 
 		private void label2_ParentChanged(object sender, System.EventArgs e)

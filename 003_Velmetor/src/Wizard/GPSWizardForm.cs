@@ -5,7 +5,7 @@ using System.Drawing;
 using System.Threading;
 using System.Windows.Forms;
 
-using MexensLib.Helpers;
+using PelnolorLib.Helpers;
 
 namespace Velmetor.Wizard
 {
@@ -32,9 +32,9 @@ namespace Velmetor.Wizard
 		public WizardOption WizardOption = WizardOption.Back;
 		private bool reallyClose = false;
 
-		private MexensLib.VelmetorAPI api;
+		private PelnolorLib.VelmetorAPI api;
 
-		public GPSWizardForm(MexensLib.VelmetorAPI api)
+		public GPSWizardForm(PelnolorLib.VelmetorAPI api)
 		{
 			InitializeComponent();
 
@@ -295,7 +295,7 @@ namespace Velmetor.Wizard
 
 		private void backMenuItem_Click(object sender, System.EventArgs e)
 		{
-			this.WizardOption = Wizard.WizardOption.Back;
+			this.WizardOption = WizardOption.Back;
 			this.reallyClose = true;
 			this.Close();
 
@@ -303,7 +303,7 @@ namespace Velmetor.Wizard
 
 		private void nextMenuItem_Click(object sender, System.EventArgs e)
 		{
-			WizardOption = Wizard.WizardOption.Next;
+			WizardOption = WizardOption.Next;
 			reallyClose = true;
 			Close();
 		}

@@ -1,4 +1,4 @@
-using MexensLib;
+using PelnolorLib;
 using Velmetor.Forms;
 using Velmetor.Wizard;
 
