@@ -1,5 +1,6 @@
 using System;
 using System.Threading;
+using System.Windows.Forms;
 using PelnolorLib.Helpers;
 
 namespace PelnolorLib
@@ -18,16 +19,11 @@ namespace PelnolorLib
 
 		private readonly VelmetorAPISettings settings;
 		private readonly Mode mode;
-		/// <summary>The UI thread's context (null when created off a UI thread).</summary>
-		private readonly SynchronizationContext uiContext;
-		private readonly Thread uiThread;
 
 		public VelmetorAPI(VelmetorAPISettings settings, Mode mode)
 		{
 			this.settings = settings;
 			this.mode = mode;
-			uiThread = Thread.CurrentThread;
-			uiContext = SynchronizationContext.Current;
 			debugReporter = new DebugReporter(this);
 			OnCreated();
 		}
@@ -78,19 +74,20 @@ namespace PelnolorLib
 		}
 
 		/// <summary>
-		/// Runs the handler on the UI thread: inline when already there or when there is no UI
-		/// context; otherwise waits for it (wait) or queues it.
+		/// Runs the handler on the UI thread (the thread of the program's first open form): inline
+		/// when already there or when no form is open; otherwise waits for it (wait) or queues it.
 		/// </summary>
 		internal void OnUIThread(Delegate handler, bool wait, params object[] args)
 		{
 			if (handler == null)
 				return;
-			if (uiContext == null || Thread.CurrentThread == uiThread)
+			Form ui = Application.OpenForms.Count > 0 ? Application.OpenForms[0] : null;
+			if (ui == null || !ui.InvokeRequired)
 				handler.DynamicInvoke(args);
 			else if (wait)
-				uiContext.Send(delegate { handler.DynamicInvoke(args); }, null);
+				ui.Invoke(handler, args);
 			else
-				uiContext.Post(delegate { handler.DynamicInvoke(args); }, null);
+				ui.BeginInvoke(handler, args);
 		}
 	}
 }
