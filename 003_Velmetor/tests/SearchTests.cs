@@ -1,0 +1,94 @@
+using System;
+using System.Reflection;
+using System.Threading;
+using System.Windows.Forms;
+using NUnit.Framework;
+using PelnolorLib;
+using PelnolorLib.Directions;
+using PelnolorLib.WindowsLive;
+
+namespace Velmetor.Tests
+{
+	/// <summary>Search and directions against the stand-in services (places around Glasgow's George Square).</summary>
+	[TestFixture, Apartment(ApartmentState.STA)]
+	public class SearchTests
+	{
+		const double Lat = 55.8612, Lon = -4.2502;
+
+		static object Field(object o, string name)
+		{
+			return o.GetType().GetField(name, BindingFlags.NonPublic | BindingFlags.Instance).GetValue(o);
+		}
+
+		/// <summary>Pumps the UI thread (where the look-ups report) until done() holds, for at most 5 s.</summary>
+		static void Until(Func<bool> done)
+		{
+			DateTime end = DateTime.Now.AddSeconds(5);
+			while (!done() && DateTime.Now < end)
+			{
+				Application.DoEvents();
+				Thread.Sleep(10);
+			}
+			Assert.IsTrue(done(), "timed out");
+		}
+
+		[Test]
+		public void SearchRestartedByANewOneFindsNearestFirstAndNothingForAnUnknownWord()
+		{
+			using (Form owner = new Form())
+			{
+				owner.CreateControl();
+				LiveSearcher searcher = new LiveSearcher(owner);
+				int completed = 0, cancelled = 0;
+				searcher.Completed += delegate { completed++; };
+				searcher.Cancelled += delegate { cancelled++; };
+				searcher.SetSearch("pizza", Lat, Lon, 10);
+				searcher.Start();
+				searcher.SetSearch("coffee", Lat, Lon, 10);
+				searcher.Start();
+				Until(() => completed == 1);
+				Thread.Sleep(200);
+				Application.DoEvents();
+				Assert.AreEqual(1, completed);
+				Assert.AreEqual(0, cancelled);
+				Assert.AreEqual(5, searcher.Results.Count);
+				Assert.AreEqual("Buchanan Street Cafe", ((Result)searcher.Results[0]).Title);
+				for (int i = 1; i < searcher.Results.Count; i++)
+					Assert.Less(((Result)searcher.Results[i - 1]).Location.Radius, ((Result)searcher.Results[i]).Location.Radius);
+
+				searcher.SetSearch("zeppelin", Lat, Lon, 10);
+				searcher.Start();
+				Until(() => completed == 2);
+				Assert.AreEqual(0, searcher.Results.Count);
+			}
+		}
+
+		[Test]
+		public void DirectionsFormGeocodesBothEndsAndFindsARouteFromStartToEnd()
+		{
+			DirectionsSearchForm form = new DirectionsSearchForm(new VelmetorAPI(new VelmetorAPISettings(), Mode.NormalPhone));
+			form.Show();
+			((TextBox)Field(form, "fromTextBox")).Text = "zeppelin hangar";
+			ComboBox from = (ComboBox)Field(form, "fromComboBox");
+			Until(() => from.Items.Count == 0);
+
+			((TextBox)Field(form, "fromTextBox")).Text = "Glasgow Cathedral";
+			((TextBox)Field(form, "toTextBox")).Text = "Botanic Gardens";
+			MenuItem search = (MenuItem)Field(form, "searchMenuItem");
+			Until(() => search.Enabled);
+			search.PerformClick();
+			Until(() => form.Route != null);
+
+			Direction first = (Direction)form.Route.Directions[0], last = (Direction)form.Route.Directions[form.Route.Directions.Count - 1];
+			Assert.AreEqual(55.8631, first.Location.Latitude, 1e-6);
+			Assert.AreEqual(-4.2343, first.Location.Longitude, 1e-6);
+			Assert.AreEqual(55.8788, last.Location.Latitude, 1e-6);
+			Assert.AreEqual(-4.2895, last.Location.Longitude, 1e-6);
+			double sum = 0;
+			foreach (Direction d in form.Route.Directions)
+				sum += d.Distance;
+			Assert.AreEqual(form.Route.TotalDistance, sum, 0.02);
+			Assert.AreEqual("Botanic Gardens", Settings.LastDirectionToSearch);
+		}
+	}
+}
