@@ -100,6 +100,7 @@ namespace PelnolorLib.Mapping
 		private readonly Dictionary<string, DateTime> failed = new Dictionary<string, DateTime>();
 		private readonly List<string> wanted = new List<string>();
 		private Thread worker;
+		private string inFlight;
 
 		public MapTiles(TileCache cache) { tileCache = cache; }
 
@@ -118,14 +119,18 @@ namespace PelnolorLib.Mapping
 			lock (memory)
 				if (memory.TryGetValue(name, out img)) return img;
 			byte[] data = tileCache.Load(name);
-			return data == null ? null : remember(name, data);
+			return data == null ? null : keep(name, decode(data));
 		}
 
-		private Image remember(string name, byte[] data)
+		private static Image decode(byte[] data)
 		{
-			Image img;
-			try { img = new Bitmap(new MemoryStream(data)); }
+			try { return new Bitmap(new MemoryStream(data)); }
 			catch (Exception) { return null; }
+		}
+
+		private Image keep(string name, Image img)
+		{
+			if (img == null) return null;
 			lock (memory)
 			{
 				if (memory.Count > 128) memory.Clear();
@@ -143,7 +148,7 @@ namespace PelnolorLib.Mapping
 				foreach (string n in names)
 				{
 					DateTime until;
-					if (!failed.TryGetValue(n, out until) || until < DateTime.Now) wanted.Add(n);
+					if (n != inFlight && (!failed.TryGetValue(n, out until) || until < DateTime.Now)) wanted.Add(n);
 				}
 				if (wanted.Count == 0) return;
 				if (worker == null)
@@ -163,18 +168,21 @@ namespace PelnolorLib.Mapping
 				lock (wanted)
 				{
 					while (wanted.Count == 0) Monitor.Wait(wanted);
-					name = wanted[0];
+					inFlight = name = wanted[0];
 					wanted.RemoveAt(0);
 				}
 				byte[] data = fetch(name);
-				if (data != null && remember(name, data) != null)
+				Image img = data == null ? null : decode(data);
+				if (img != null)
 				{
 					tileCache.Save(name, data);
+					keep(name, img);
+					lock (wanted) inFlight = null;
 					Action arrived = TileArrived;
 					if (arrived != null) arrived();
 				}
 				else
-					lock (wanted) failed[name] = DateTime.Now.AddSeconds(15);
+					lock (wanted) { failed[name] = DateTime.Now.AddSeconds(15); inFlight = null; }
 			}
 		}
 
