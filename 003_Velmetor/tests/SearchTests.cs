@@ -1,11 +1,14 @@
 using System;
+using System.IO;
 using System.Reflection;
+using System.Runtime.Serialization;
 using System.Threading;
 using System.Windows.Forms;
 using NUnit.Framework;
 using PelnolorLib;
 using PelnolorLib.Directions;
 using PelnolorLib.WindowsLive;
+using Velmetor.PPC;
 
 namespace Velmetor.Tests
 {
@@ -33,7 +36,43 @@ namespace Velmetor.Tests
 		}
 
 		[Test]
-		public void SearchRestartedByANewOneFindsNearestFirstAndNothingForAnUnknownWord()
+		public void SearchFormListsNearestFirstKeepsHistoryShowsOnMapCallsAndFindsNothingForAnUnknownWord()
+		{
+			Settings.Latitude = Lat;
+			Settings.Longitude = Lon;
+			DashForm dash = (DashForm)FormatterServices.GetUninitializedObject(typeof(DashForm));
+			typeof(Form).GetConstructor(Type.EmptyTypes).Invoke(dash, null);
+			VelmetorAPI api = new VelmetorAPI(new VelmetorAPISettings(), Mode.NormalPhone);
+			typeof(DashForm).GetField("velmetorAPI", BindingFlags.NonPublic | BindingFlags.Instance).SetValue(dash, api);
+			MapForm map = new MapForm(dash, api);
+			SearchForm form = new SearchForm(map, map);
+			form.Show();
+			TextBox text = (TextBox)Field(form, "searchTextBox");
+			ListView list = (ListView)Field(form, "resultsListBox");
+
+			text.Text = "zeppelin";
+			((MenuItem)Field(form, "searchMenuItem")).PerformClick();
+			Until(() => form.Text == "Velmetor");
+			Assert.AreEqual("No results", list.Items[0].Text);
+
+			text.Text = "coffee";
+			((MenuItem)Field(form, "searchMenuItem")).PerformClick();
+			Until(() => form.Text == "Velmetor");
+			Assert.AreEqual("coffee", File.ReadAllLines(Path.Combine(DashForm.startDir, "hist.hst"))[0]);
+			Assert.AreEqual(5, list.Items.Count);
+			Assert.AreEqual("240.30M , Buchanan Street Cafe - 0141 496 0105", list.Items[0].Text);
+			for (int i = 1; i < list.Items.Count; i++)
+				Assert.Less(((SearchListViewItem)list.Items[i - 1]).Result.Location.Radius, ((SearchListViewItem)list.Items[i]).Result.Location.Radius);
+
+			((MenuItem)Field(form, "callMenuItem")).PerformClick();
+			StringAssert.EndsWith("0141 496 0105\n", File.ReadAllText(Path.Combine(ServerFixture.LogDir, "phone.log")));
+			((MenuItem)Field(form, "mapMenuItem")).PerformClick();
+			Assert.AreEqual("Buchanan Street Cafe", ((Label)Field(map, "firstLabel")).Text);
+			Assert.AreEqual("150 Buchanan St, G1 2JX", ((Label)Field(map, "thirdLabel")).Text);
+		}
+
+		[Test]
+		public void ASearchStartedWhileOneRunsReplacesIt()
 		{
 			using (Form owner = new Form())
 			{
@@ -51,15 +90,7 @@ namespace Velmetor.Tests
 				Application.DoEvents();
 				Assert.AreEqual(1, completed);
 				Assert.AreEqual(0, cancelled);
-				Assert.AreEqual(5, searcher.Results.Count);
 				Assert.AreEqual("Buchanan Street Cafe", ((Result)searcher.Results[0]).Title);
-				for (int i = 1; i < searcher.Results.Count; i++)
-					Assert.Less(((Result)searcher.Results[i - 1]).Location.Radius, ((Result)searcher.Results[i]).Location.Radius);
-
-				searcher.SetSearch("zeppelin", Lat, Lon, 10);
-				searcher.Start();
-				Until(() => completed == 2);
-				Assert.AreEqual(0, searcher.Results.Count);
 			}
 		}
 
