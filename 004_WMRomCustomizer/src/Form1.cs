@@ -35,9 +35,9 @@ namespace WMRom_Customizer
 			RegistryKey rk1 = Registry.LocalMachine;
 			// The sense is inverted: "4-Way Nav" 0 checks checkBox7, and writePIETAB writes 0 for
 			// checked and 1 otherwise.
-			if((rk1.OpenSubKey("\\Software\\Microsoft\\Internet Explorer\\Navigation",true))!=null)
+			if((rk1.OpenSubKey("Software\\Microsoft\\Internet Explorer\\Navigation",true))!=null)
 			{
-				RegistryKey sk1 = rk1.OpenSubKey("\\Software\\Microsoft\\Internet Explorer\\Navigation",true);
+				RegistryKey sk1 = rk1.OpenSubKey("Software\\Microsoft\\Internet Explorer\\Navigation",true);
 				string value = "";
 				if (sk1.GetValue("4-Way Nav")!=null)
 				{
@@ -53,9 +53,9 @@ namespace WMRom_Customizer
 				}
 			}
 			RegistryKey rk2 = Registry.CurrentUser;
-			if((rk2.OpenSubKey("\\Software\\Microsoft\\Windows\\CurrentVersion\\Explorer\\Shell Folders",true))!=null)
+			if((rk2.OpenSubKey("Software\\Microsoft\\Windows\\CurrentVersion\\Explorer\\Shell Folders",true))!=null)
 			{
-				RegistryKey sk1 = rk2.OpenSubKey("\\Software\\Microsoft\\Windows\\CurrentVersion\\Explorer\\Shell Folders",true);
+				RegistryKey sk1 = rk2.OpenSubKey("Software\\Microsoft\\Windows\\CurrentVersion\\Explorer\\Shell Folders",true);
 				string value = "";
 				if (sk1.GetValue("Cache")!=null)
 				{
@@ -77,9 +77,9 @@ namespace WMRom_Customizer
 		private void readMiscTAB()
 		{
 			RegistryKey rk1 = Registry.LocalMachine;
-			if((rk1.OpenSubKey("\\Security\\Policies\\Policies",true))!=null)
+			if((rk1.OpenSubKey("Security\\Policies\\Policies",true))!=null)
 			{
-				RegistryKey sk1 = rk1.OpenSubKey("\\Security\\Policies\\Policies",true);
+				RegistryKey sk1 = rk1.OpenSubKey("Security\\Policies\\Policies",true);
 				string value = ""; //I'm using string because I can't figure out how to use bool and compare it to the registry
 				// A value of 1 checks the box and any other value clears it; writeMiscTAB writes
 				// only 1 or 0.
@@ -98,9 +98,9 @@ namespace WMRom_Customizer
 				}
 			}
 			RegistryKey rk2 = Registry.LocalMachine;
-			if((rk2.OpenSubKey(@"\System\StorageManager\Profiles\EXT_FLASHDRV",true))!=null)
+			if((rk2.OpenSubKey(@"System\StorageManager\Profiles\EXT_FLASHDRV",true))!=null)
 			{
-				RegistryKey sk1 = rk2.OpenSubKey(@"\System\StorageManager\Profiles\EXT_FLASHDRV",true);
+				RegistryKey sk1 = rk2.OpenSubKey(@"System\StorageManager\Profiles\EXT_FLASHDRV",true);
 				string value = "";
 				if (sk1.GetValue("MountHidden")!=null)
 				{
@@ -118,9 +118,9 @@ namespace WMRom_Customizer
 				}
 			}
 			RegistryKey rk3 = Registry.CurrentUser;
-			if((rk3.OpenSubKey(@"\ControlPanel\Phone",true))!=null)
+			if((rk3.OpenSubKey(@"ControlPanel\Phone",true))!=null)
 			{
-				RegistryKey rk4 = rk3.OpenSubKey(@"\ControlPanel\Phone",true);
+				RegistryKey rk4 = rk3.OpenSubKey(@"ControlPanel\Phone",true);
 				if (rk4.GetValue("ShowSIM")!=null)
 				{
 					string value = rk4.GetValue("ShowSIM").ToString();
@@ -137,9 +137,9 @@ namespace WMRom_Customizer
 		private void readCommsTAB()
 		{
 			RegistryKey rk1 = Registry.LocalMachine; 
-			if((rk1.OpenSubKey("\\ControlPanel\\Phone",true))!=null)
+			if((rk1.OpenSubKey("ControlPanel\\Phone",true))!=null)
 			{
-				RegistryKey skDCT = rk1.OpenSubKey("\\ControlPanel\\Phone",true);
+				RegistryKey skDCT = rk1.OpenSubKey("ControlPanel\\Phone",true);
 				string checkValue = "";
 				if (skDCT.GetValue("Flags2")!=null)
 				{
@@ -156,9 +156,9 @@ namespace WMRom_Customizer
 				}
 			}
 			RegistryKey rkSMSSent = Registry.LocalMachine;
-			if((rkSMSSent.OpenSubKey("\\Software\\Microsoft\\Inbox\\Settings",true))!=null)
+			if((rkSMSSent.OpenSubKey("Software\\Microsoft\\Inbox\\Settings",true))!=null)
 			{
-				RegistryKey skSMSSent = rkSMSSent.OpenSubKey("\\Software\\Microsoft\\Inbox\\Settings",true);
+				RegistryKey skSMSSent = rkSMSSent.OpenSubKey("Software\\Microsoft\\Inbox\\Settings",true);
 				string checkValue = "";
 				if (skSMSSent.GetValue("SMSNoSentMsg")!=null)
 				{
@@ -174,9 +174,9 @@ namespace WMRom_Customizer
 				}
 			}
 			RegistryKey rkBTName = Registry.CurrentUser;
-			if((rkBTName.OpenSubKey("\\Software\\Microsoft\\Bluetooth\\Settings",true))!=null)
+			if((rkBTName.OpenSubKey("Software\\Microsoft\\Bluetooth\\Settings",true))!=null)
 			{
-				RegistryKey skBTName = rkBTName.OpenSubKey("\\Software\\Microsoft\\Bluetooth\\Settings",true);
+				RegistryKey skBTName = rkBTName.OpenSubKey("Software\\Microsoft\\Bluetooth\\Settings",true);
 				skBTName.CreateSubKey("LocalName");
 				string checkValue = "";
 				if (skBTName.GetValue("LocalName")!=null)
@@ -186,9 +186,9 @@ namespace WMRom_Customizer
 				}
 			}
 			RegistryKey rkOBEX = Registry.LocalMachine;
-			if((rkOBEX.OpenSubKey("\\Software\\Microsoft\\Obex",true))!=null)
+			if((rkOBEX.OpenSubKey("Software\\Microsoft\\Obex",true))!=null)
 			{
-				RegistryKey skOBEX = rkOBEX.OpenSubKey("\\Software\\Microsoft\\Obex",true);
+				RegistryKey skOBEX = rkOBEX.OpenSubKey("Software\\Microsoft\\Obex",true);
 				string checkValue = "";
 				if (skOBEX.GetValue("IsEnabled")!=null)
 				{
@@ -204,9 +204,9 @@ namespace WMRom_Customizer
 				}
 			}
 			RegistryKey rkA2DPBitpool = Registry.LocalMachine;
-			if((rkA2DPBitpool.OpenSubKey("\\Software\\Microsoft\\Bluetooth\\A2DP\\Settings",true))!=null)
+			if((rkA2DPBitpool.OpenSubKey("Software\\Microsoft\\Bluetooth\\A2DP\\Settings",true))!=null)
 			{
-				RegistryKey skA2DPBitpool = rkA2DPBitpool.OpenSubKey("\\Software\\Microsoft\\Bluetooth\\A2DP\\Settings",true);
+				RegistryKey skA2DPBitpool = rkA2DPBitpool.OpenSubKey("Software\\Microsoft\\Bluetooth\\A2DP\\Settings",true);
 				string checkValue = "";
 				if (skA2DPBitpool.GetValue("UseJointStereo")!=null)
 				{
@@ -224,9 +224,9 @@ namespace WMRom_Customizer
 				}
 			}
 			RegistryKey rkA2DPBitpool2 = Registry.LocalMachine;
-			if((rkA2DPBitpool2.OpenSubKey("\\Software\\Microsoft\\Bluetooth\\A2DP\\Settings",true))!=null)
+			if((rkA2DPBitpool2.OpenSubKey("Software\\Microsoft\\Bluetooth\\A2DP\\Settings",true))!=null)
 			{
-				RegistryKey skA2DPBitpool2 = rkA2DPBitpool2.OpenSubKey("\\Software\\Microsoft\\Bluetooth\\A2DP\\Settings",true);
+				RegistryKey skA2DPBitpool2 = rkA2DPBitpool2.OpenSubKey("Software\\Microsoft\\Bluetooth\\A2DP\\Settings",true);
 				string checkValue2 = "";
 				if (skA2DPBitpool2.GetValue("Bitpool")!=null)
 				{
@@ -235,9 +235,9 @@ namespace WMRom_Customizer
 				}
 			}
 			RegistryKey rkAlwaysOn = Registry.LocalMachine;
-			if ((rkAlwaysOn.OpenSubKey("\\Comm\\ConnMgr\\Providers\\{7C4B7A38-5FF7-4bc1-80F6-5DA7870BB1AA}\\Connections",true))!=null)
+			if ((rkAlwaysOn.OpenSubKey("Comm\\ConnMgr\\Providers\\{7C4B7A38-5FF7-4bc1-80F6-5DA7870BB1AA}\\Connections",true))!=null)
 			{
-				RegistryKey skAlwaysOn = rkAlwaysOn.OpenSubKey("\\Comm\\ConnMgr\\Providers\\{7C4B7A38-5FF7-4bc1-80F6-5DA7870BB1AA}\\Connections",true);
+				RegistryKey skAlwaysOn = rkAlwaysOn.OpenSubKey("Comm\\ConnMgr\\Providers\\{7C4B7A38-5FF7-4bc1-80F6-5DA7870BB1AA}\\Connections",true);
 				// Each connection name is added to the list. When several have AlwaysOn set to 1,
 				// the last one found stays selected. Setting checkBox11 here raises
 				// checkBox11_CheckStateChanged, which toggles listBox1 the same way the block
@@ -246,7 +246,7 @@ namespace WMRom_Customizer
 				{
 					listBox1.Items.Add(mySubKeyname);
 
-					RegistryKey skAlwaysOn1 = skAlwaysOn.OpenSubKey(@"\" + mySubKeyname, true);
+					RegistryKey skAlwaysOn1 = skAlwaysOn.OpenSubKey(mySubKeyname, true);
 					if (skAlwaysOn1.GetValue("AlwaysOn").ToString() == "1")
 					{
 						checkBox11.Checked = true;
@@ -266,9 +266,9 @@ namespace WMRom_Customizer
 		private void readPerformanceTAB()
 		{
 			RegistryKey rkMA = Registry.LocalMachine;
-			if((rkMA.OpenSubKey("\\System\\GWE\\Menu",true))!=null)
+			if((rkMA.OpenSubKey("System\\GWE\\Menu",true))!=null)
 			{
-				RegistryKey skMA = rkMA.OpenSubKey("\\System\\GWE\\Menu",true);
+				RegistryKey skMA = rkMA.OpenSubKey("System\\GWE\\Menu",true);
 				string MAcheckValue = "";
 				if (skMA.GetValue("AniType")!=null)
 				{
@@ -286,9 +286,9 @@ namespace WMRom_Customizer
 				}
 			}
 			RegistryKey rkGC = Registry.LocalMachine;
-			if((rkGC.OpenSubKey("\\SYSTEM\\GDI\\GLYPHCACHE",true))!=null)
+			if((rkGC.OpenSubKey("SYSTEM\\GDI\\GLYPHCACHE",true))!=null)
 			{
-				RegistryKey skGC = rkGC.OpenSubKey("\\SYSTEM\\GDI\\GLYPHCACHE",true);
+				RegistryKey skGC = rkGC.OpenSubKey("SYSTEM\\GDI\\GLYPHCACHE",true);
 				string GCcheckValue = "";
 				if (skGC.GetValue("limit")!=null)
 				{
@@ -298,9 +298,9 @@ namespace WMRom_Customizer
 
 			}
 			RegistryKey rkFC = Registry.LocalMachine;
-			if((rkFC.OpenSubKey("\\System\\StorageManager\\FATFS",true))!=null)
+			if((rkFC.OpenSubKey("System\\StorageManager\\FATFS",true))!=null)
 			{
-				RegistryKey skFC = rkFC.OpenSubKey("\\System\\StorageManager\\FATFS",true);
+				RegistryKey skFC = rkFC.OpenSubKey("System\\StorageManager\\FATFS",true);
 				string FCcheckValue = "";
 				if (skFC.GetValue("EnableCache")!=null)
 				{
@@ -316,9 +316,9 @@ namespace WMRom_Customizer
 				}
 			}
 			RegistryKey rkFCS = Registry.LocalMachine;
-			if((rkFCS.OpenSubKey("\\System\\StorageManager\\FATFS",true))!=null)
+			if((rkFCS.OpenSubKey("System\\StorageManager\\FATFS",true))!=null)
 			{
-				RegistryKey skFCS = rkFCS.OpenSubKey("\\System\\StorageManager\\FATFS",true);
+				RegistryKey skFCS = rkFCS.OpenSubKey("System\\StorageManager\\FATFS",true);
 				string FCScheckValue = "";
 				if (skFCS.GetValue("CacheSize")!=null)
 				{
@@ -345,9 +345,9 @@ namespace WMRom_Customizer
 				}
 			}
 			RegistryKey rkFC2 = Registry.LocalMachine; 
-			if((rkFC2.OpenSubKey("\\System\\StorageManager\\Filters\\fsreplxfilt",true))!=null)
+			if((rkFC2.OpenSubKey("System\\StorageManager\\Filters\\fsreplxfilt",true))!=null)
 			{
-				RegistryKey skFC2 = rkFC2.OpenSubKey("\\System\\StorageManager\\Filters\\fsreplxfilt",true);
+				RegistryKey skFC2 = rkFC2.OpenSubKey("System\\StorageManager\\Filters\\fsreplxfilt",true);
 				string FC2checkValue = "";
 				if (skFC2.GetValue("ReplStoreCacheSize")!=null)
 				{
@@ -360,9 +360,9 @@ namespace WMRom_Customizer
 		private void readKeyboardTAB()
 		{
 			RegistryKey rkKB = Registry.LocalMachine;
-			if((rkKB.OpenSubKey("\\Software\\OEM\\Qwerty",true))!=null)
+			if((rkKB.OpenSubKey("Software\\OEM\\Qwerty",true))!=null)
 			{
-				RegistryKey skKB = rkKB.OpenSubKey("\\Software\\OEM\\Qwerty",true);
+				RegistryKey skKB = rkKB.OpenSubKey("Software\\OEM\\Qwerty",true);
 				if (skKB.GetValue("Layout")!=null)
 				{
 					string checkValue = skKB.GetValue("Layout").ToString();
@@ -406,9 +406,9 @@ namespace WMRom_Customizer
 		private void readUITAB()
 		{
 			RegistryKey rkGoogle = Registry.LocalMachine;
-			if ((rkGoogle.OpenSubKey("\\Services\\Windows Live\\HSAppPlugins", true)) != null)
+			if ((rkGoogle.OpenSubKey("Services\\Windows Live\\HSAppPlugins", true)) != null)
 			{
-			    RegistryKey skGoogle = rkGoogle.OpenSubKey("\\Services\\Windows Live\\HSAppPlugins", true);
+			    RegistryKey skGoogle = rkGoogle.OpenSubKey("Services\\Windows Live\\HSAppPlugins", true);
 			    if (skGoogle.GetValue("searchURL") != null)
 			    {
 			        string checkURLGoogle = skGoogle.GetValue("searchURL").ToString();
@@ -425,9 +425,9 @@ namespace WMRom_Customizer
 			    }
 			}	
 			RegistryKey rkTS = Registry.LocalMachine;			
-			if((rkTS.OpenSubKey("\\System\\GWE",true))!=null)
+			if((rkTS.OpenSubKey("System\\GWE",true))!=null)
 			{
-				RegistryKey skTS = rkTS.OpenSubKey("\\System\\GWE",true);
+				RegistryKey skTS = rkTS.OpenSubKey("System\\GWE",true);
 				string TScheckValue = "";
 				if (skTS.GetValue("cyHScr")!=null)
 				{
@@ -443,9 +443,9 @@ namespace WMRom_Customizer
 				}
 			}
 			RegistryKey rkSA = Registry.LocalMachine;
-			if((rkSA.OpenSubKey("\\System\\GWE",true))!=null)
+			if((rkSA.OpenSubKey("System\\GWE",true))!=null)
 			{
-				RegistryKey skSA =rkSA.OpenSubKey("\\System\\GWE",true);
+				RegistryKey skSA =rkSA.OpenSubKey("System\\GWE",true);
 				string SAcheckValue = "";
 				if (skSA.GetValue("cyVScr")!=null)
 				{
@@ -461,9 +461,9 @@ namespace WMRom_Customizer
 				}
 			}
 			RegistryKey rkBI = Registry.LocalMachine;
-			if((rkBI.OpenSubKey("\\Services\\Power",true))!=null)
+			if((rkBI.OpenSubKey("Services\\Power",true))!=null)
 			{                                                
-				RegistryKey skBI = rkBI.OpenSubKey("\\Services\\Power",true);
+				RegistryKey skBI = rkBI.OpenSubKey("Services\\Power",true);
 				string BIcheckValue = "";
 				if (skBI.GetValue("ShowIcon")!=null)
 				{
@@ -481,9 +481,9 @@ namespace WMRom_Customizer
 				}
 			}
 			RegistryKey rkCTD = Registry.LocalMachine;
-			if((rkCTD.OpenSubKey("\\Software\\Microsoft\\Shell",true))!=null)
+			if((rkCTD.OpenSubKey("Software\\Microsoft\\Shell",true))!=null)
 			{                                          
-				RegistryKey skCTD = rkCTD.OpenSubKey("\\Software\\Microsoft\\Shell",true);
+				RegistryKey skCTD = rkCTD.OpenSubKey("Software\\Microsoft\\Shell",true);
 				string CTDcheckValue = "";
 				if (skCTD.GetValue("TBOpt")!=null)
 				{
@@ -522,9 +522,9 @@ namespace WMRom_Customizer
 		private void readPhoneTAB()
 		{
 			RegistryKey rk7a = Registry.LocalMachine;
-			if((rk7a.OpenSubKey("\\SOFTWARE\\OEM\\PhoneSetting",true))!=null)
+			if((rk7a.OpenSubKey("SOFTWARE\\OEM\\PhoneSetting",true))!=null)
 			{
-				RegistryKey sk7a = rk7a.OpenSubKey("\\SOFTWARE\\OEM\\PhoneSetting",true);
+				RegistryKey sk7a = rk7a.OpenSubKey("SOFTWARE\\OEM\\PhoneSetting",true);
 				string checkValue7a = "";
 				// When the value is missing the box is cleared explicitly; the other readers leave
 				// the control untouched in that case.
@@ -544,9 +544,9 @@ namespace WMRom_Customizer
 				{ checkBox2.Checked = false; }
 			}
 			RegistryKey rk7b = Registry.LocalMachine;
-			if((rk7b.OpenSubKey("\\Security\\Phone\\Skin",true))!=null)
+			if((rk7b.OpenSubKey("Security\\Phone\\Skin",true))!=null)
 			{
-				RegistryKey sk7b = rk7b.OpenSubKey("\\Security\\Phone\\Skin",true);
+				RegistryKey sk7b = rk7b.OpenSubKey("Security\\Phone\\Skin",true);
 				string checkValue7b = "";
 				if (sk7b.GetValue("Enabled")!=null)
 				{
@@ -562,9 +562,9 @@ namespace WMRom_Customizer
 				}
 			}
 			RegistryKey rk7c = Registry.CurrentUser;
-			if((rk7c.OpenSubKey("\\ControlPanel\\Sounds\\LoudestInCallVolume",true))!=null)
+			if((rk7c.OpenSubKey("ControlPanel\\Sounds\\LoudestInCallVolume",true))!=null)
 			{
-				RegistryKey sk7c = rk7c.OpenSubKey("\\ControlPanel\\Sounds\\LoudestInCallVolume",true);
+				RegistryKey sk7c = rk7c.OpenSubKey("ControlPanel\\Sounds\\LoudestInCallVolume",true);
 
 				string checkValue7c = "";
 				if (sk7c.GetValue("Script")!=null)
@@ -583,9 +583,9 @@ namespace WMRom_Customizer
 				}
 			}
 			RegistryKey rk7d = Registry.LocalMachine;
-			if ((rk7d.OpenSubKey("\\Drivers\\BuiltIn\\RIL", true)) != null)
+			if ((rk7d.OpenSubKey("Drivers\\BuiltIn\\RIL", true)) != null)
 			{
-			    RegistryKey sk7d = rk7d.OpenSubKey("\\Drivers\\BuiltIn\\RIL", true);
+			    RegistryKey sk7d = rk7d.OpenSubKey("Drivers\\BuiltIn\\RIL", true);
 			    string checkValue7d = "";
 			    if (sk7d.GetValue("EnableDTMFSupport") != null)
 			    {
@@ -604,9 +604,9 @@ namespace WMRom_Customizer
 		private void writeUITAB()
 		{
 			RegistryKey rkGoogle = Registry.LocalMachine;
-			if ((rkGoogle.OpenSubKey("\\Services\\Windows Live\\HSAppPlugins", true)) != null)
+			if ((rkGoogle.OpenSubKey("Services\\Windows Live\\HSAppPlugins", true)) != null)
 			{
-			    RegistryKey skGoogle = rkGoogle.OpenSubKey("\\Services\\Windows Live\\HSAppPlugins", true);
+			    RegistryKey skGoogle = rkGoogle.OpenSubKey("Services\\Windows Live\\HSAppPlugins", true);
 			    // searchURL is replaced only when the value already exists; a missing value is
 			    // never created here.
 			    if (skGoogle.GetValue("searchURL") != null)
@@ -622,7 +622,7 @@ namespace WMRom_Customizer
 			        }
 			    }
 			}
-			RegistryKey rk1 = Registry.LocalMachine.OpenSubKey("\\System\\GWE",true);
+			RegistryKey rk1 = Registry.LocalMachine.OpenSubKey("System\\GWE",true);
 			if (checkBox4.Checked)
 			{
 				// Each box writes the same number, 10 or 13 here, to the height of one scroll bar
@@ -649,8 +649,8 @@ namespace WMRom_Customizer
 				rk1.SetValue("cxHScr", 20, RegistryValueKind.DWord);
 			}
 			RegistryKey reg1 = Registry.LocalMachine;
-			RegistryKey rkBI = reg1.OpenSubKey(@"\Services\Power",true);
-			RegistryKey rkWM = reg1.OpenSubKey(@"\Services\WirelessMgr",true);
+			RegistryKey rkBI = reg1.OpenSubKey(@"Services\Power",true);
+			RegistryKey rkWM = reg1.OpenSubKey(@"Services\WirelessMgr",true);
 			if (checkBox6.Checked==true)
 			{
 				// Only ShowIcon is read back. Keep under WirelessMgr gets the same 0 or 1 on every
@@ -664,7 +664,7 @@ namespace WMRom_Customizer
 				rkWM.SetValue("Keep",1,RegistryValueKind.DWord);
 			}
 			RegistryKey reg2 = Registry.LocalMachine;
-			RegistryKey rkTitle = reg2.OpenSubKey("\\Software\\Microsoft\\Shell",true);
+			RegistryKey rkTitle = reg2.OpenSubKey("Software\\Microsoft\\Shell",true);
 			// The TBOpt numbers 0 to 4 must match the table in readUITAB. Only Battery clears
 			// ShowTitleBarClock, and text outside the five items writes nothing.
 			if (comboBox4.Text == "Time")
@@ -699,7 +699,7 @@ namespace WMRom_Customizer
 		}
 		private void writePerformanceTAB()
 		{
-			RegistryKey rkMA = Registry.LocalMachine.OpenSubKey(@"\System\GWE\Menu",true);
+			RegistryKey rkMA = Registry.LocalMachine.OpenSubKey(@"System\GWE\Menu",true);
 			if (checkBox1.Checked)
 			{
 				rkMA.SetValue("AniType", 0, RegistryValueKind.DWord);
@@ -709,7 +709,7 @@ namespace WMRom_Customizer
 				rkMA.SetValue("AniType", 6, RegistryValueKind.DWord);
 			}
 			RegistryKey rkGC1 = Registry.LocalMachine;
-			RegistryKey rkGC = rkGC1.OpenSubKey(@"\SYSTEM\GDI\GLYPHCACHE",true);
+			RegistryKey rkGC = rkGC1.OpenSubKey(@"SYSTEM\GDI\GLYPHCACHE",true);
 			// Only the two listed sizes are written; any other typed text leaves limit unchanged.
 			// The reader shows whatever number is stored.
 			if (comboBox1.Text == "8192")
@@ -722,7 +722,7 @@ namespace WMRom_Customizer
 				rkGC.SetValue("limit", 32768, RegistryValueKind.DWord);
 			}
 			RegistryKey rkFC1 = Registry.LocalMachine;
-			RegistryKey rkFC = rkFC1.OpenSubKey(@"\System\StorageManager\FATFS",true);
+			RegistryKey rkFC = rkFC1.OpenSubKey(@"System\StorageManager\FATFS",true);
 			if (checkBox3.Checked)
 			{
 				rkFC.SetValue("EnableCache", 1, RegistryValueKind.DWord);
@@ -737,7 +737,7 @@ namespace WMRom_Customizer
 			if (checkBox3.Checked)
 			{
 				comboBox2.Enabled = true;
-				RegistryKey rkFC2 = Registry.LocalMachine.OpenSubKey(@"\System\StorageManager\FATFS",true);
+				RegistryKey rkFC2 = Registry.LocalMachine.OpenSubKey(@"System\StorageManager\FATFS",true);
 				// "Auto" is stored as 0 to match the read side. Any other text leaves CacheSize as
 				// it was.
 				if (comboBox2.Text == "Auto")
@@ -755,7 +755,7 @@ namespace WMRom_Customizer
 				comboBox2.Enabled = false;
 			}
 			RegistryKey rkFCS1 = Registry.LocalMachine;
-			RegistryKey rkFCS = rkFCS1.OpenSubKey(@"\System\StorageManager\Filters\fsreplxfilt",true);
+			RegistryKey rkFCS = rkFCS1.OpenSubKey(@"System\StorageManager\Filters\fsreplxfilt",true);
 			// Only "0" and "4096" are written. The return is harmless because this is the last
 			// step of the method.
 			if (comboBox3.Text == "0")
@@ -771,9 +771,9 @@ namespace WMRom_Customizer
 		private void writeKeyboardTAB()
 		{
 			RegistryKey rkKB = Registry.LocalMachine;
-			if((rkKB.OpenSubKey("\\Software\\OEM\\Qwerty",true))!=null)
+			if((rkKB.OpenSubKey("Software\\OEM\\Qwerty",true))!=null)
 			{
-				RegistryKey skKB = rkKB.OpenSubKey("\\Software\\OEM\\Qwerty",true);
+				RegistryKey skKB = rkKB.OpenSubKey("Software\\OEM\\Qwerty",true);
 				string checkValue = skKB.GetValue("Layout").ToString();
 				if (KBLayoutComboBox.Text == "Cingular")
 				{
@@ -809,9 +809,9 @@ namespace WMRom_Customizer
 		private void writePhoneTAB()
 		{
 			RegistryKey rk5a = Registry.LocalMachine;
-			if((rk5a.OpenSubKey("\\SOFTWARE\\OEM\\PhoneSetting",true))!=null)
+			if((rk5a.OpenSubKey("SOFTWARE\\OEM\\PhoneSetting",true))!=null)
 			{
-				RegistryKey sk5a = rk5a.OpenSubKey("\\SOFTWARE\\OEM\\PhoneSetting",true);
+				RegistryKey sk5a = rk5a.OpenSubKey("SOFTWARE\\OEM\\PhoneSetting",true);
 				if (checkBox2.Checked == true)
 				{
 					sk5a.SetValue("ShowNITZPage", 1, RegistryValueKind.DWord);
@@ -822,7 +822,7 @@ namespace WMRom_Customizer
 				}
 			}
 			RegistryKey rk5b = Registry.LocalMachine;
-			RegistryKey sk5b = rk5b.OpenSubKey("\\Security\\Phone\\Skin",true);
+			RegistryKey sk5b = rk5b.OpenSubKey("Security\\Phone\\Skin",true);
 			if (checkBox8.Checked == true)
 			{
 				sk5b.SetValue("Enabled", 1, RegistryValueKind.DWord);
@@ -832,9 +832,9 @@ namespace WMRom_Customizer
 				sk5b.SetValue("Enabled", 0, RegistryValueKind.DWord);
 			}
 			RegistryKey rk6 = Registry.CurrentUser;
-			RegistryKey sk6 = rk6.OpenSubKey("\\ControlPanel\\Sounds\\LoudestInCallVolume",true);
-			RegistryKey sk7 = rk6.OpenSubKey("\\ControlPanel\\Sounds\\StandardInCallVolume",true);
-			RegistryKey sk8 = rk6.OpenSubKey("\\ControlPanel\\Sounds\\QuietestInCallVolume",true);
+			RegistryKey sk6 = rk6.OpenSubKey("ControlPanel\\Sounds\\LoudestInCallVolume",true);
+			RegistryKey sk7 = rk6.OpenSubKey("ControlPanel\\Sounds\\StandardInCallVolume",true);
+			RegistryKey sk8 = rk6.OpenSubKey("ControlPanel\\Sounds\\QuietestInCallVolume",true);
 
 			// Registry value names are matched without regard to case, so "script" here is the
 			// value readPhoneTAB reads as "Script". All three volume levels get the same string,
@@ -852,7 +852,7 @@ namespace WMRom_Customizer
 				sk8.SetValue("script", "", RegistryValueKind.String);
 			}
 			RegistryKey rk9 = Registry.LocalMachine;
-			RegistryKey sk9 = rk9.OpenSubKey("\\Drivers\\BuiltIn\\RIL",true);
+			RegistryKey sk9 = rk9.OpenSubKey("Drivers\\BuiltIn\\RIL",true);
 			if (checkBox9.Checked == true)
 			{
 				sk9.SetValue("EnableDTMFSupport", 1, RegistryValueKind.DWord);
@@ -862,7 +862,7 @@ namespace WMRom_Customizer
 		}
 		private void writeCommsTAB()
 		{
-			RegistryKey rk1 = Registry.LocalMachine.OpenSubKey("\\ControlPanel\\Phone",true);
+			RegistryKey rk1 = Registry.LocalMachine.OpenSubKey("ControlPanel\\Phone",true);
 			if (checkBox12.Checked == true)
 			{
 				rk1.SetValue("Flags2", 16,RegistryValueKind.DWord);
@@ -875,11 +875,11 @@ namespace WMRom_Customizer
 			RegistryKey rkSMSSent = Registry.LocalMachine;
 			// Settings is created under Inbox when missing, so the reopen below finds it. This
 			// requires the Inbox key itself to exist.
-			if((rkSMSSent.OpenSubKey("\\Software\\Microsoft\\Inbox\\Settings",true))==null)
+			if((rkSMSSent.OpenSubKey("Software\\Microsoft\\Inbox\\Settings",true))==null)
 			{
-				rkSMSSent.OpenSubKey("\\Software\\Microsoft\\Inbox",true).CreateSubKey("Settings");
+				rkSMSSent.OpenSubKey("Software\\Microsoft\\Inbox",true).CreateSubKey("Settings");
 			}
-			RegistryKey skSMSSent = rkSMSSent.OpenSubKey("\\Software\\Microsoft\\Inbox\\Settings",true);
+			RegistryKey skSMSSent = rkSMSSent.OpenSubKey("Software\\Microsoft\\Inbox\\Settings",true);
 			if (checkBox15.Checked == true)
 			{
 				skSMSSent.SetValue("SMSNoSentMsg", 1,RegistryValueKind.DWord);
@@ -890,11 +890,11 @@ namespace WMRom_Customizer
 			}
 			//BT Naming
 			RegistryKey rkBTName = Registry.CurrentUser;
-			RegistryKey skBTName = rkBTName.OpenSubKey("\\Software\\Microsoft\\Bluetooth\\Settings",true);
+			RegistryKey skBTName = rkBTName.OpenSubKey("Software\\Microsoft\\Bluetooth\\Settings",true);
 			skBTName.SetValue("LocalName", textBox4.Text.ToString(),RegistryValueKind.String);
 			// OBEX
 			RegistryKey rkOBEX = Registry.LocalMachine;
-			RegistryKey skOBEX = rkOBEX.OpenSubKey("\\Software\\Microsoft\\Obex", true);
+			RegistryKey skOBEX = rkOBEX.OpenSubKey("Software\\Microsoft\\Obex", true);
 			if (checkBox13.Checked == true)
 			{
 				skOBEX.SetValue("IsEnabled", 1, RegistryValueKind.DWord);
@@ -905,7 +905,7 @@ namespace WMRom_Customizer
 			}
 			// A2DP Improved Stereo
 			RegistryKey rkA2DP = Registry.LocalMachine;
-			RegistryKey skA2DP = rkA2DP.OpenSubKey("\\Software\\Microsoft\\Bluetooth\\A2DP\\Settings",true);
+			RegistryKey skA2DP = rkA2DP.OpenSubKey("Software\\Microsoft\\Bluetooth\\A2DP\\Settings",true);
 			if (checkBox14.Checked == true)
 			{
 				skA2DP.SetValue("UseJointStereo", 0,RegistryValueKind.DWord);
@@ -916,7 +916,7 @@ namespace WMRom_Customizer
 			}
 			// A2DP Stereo Bitpool
 			RegistryKey rkA2DP2 = Registry.LocalMachine;
-			RegistryKey skA2DP2 = rkA2DP2.OpenSubKey("\\Software\\Microsoft\\Bluetooth\\A2DP\\Settings",true);
+			RegistryKey skA2DP2 = rkA2DP2.OpenSubKey("Software\\Microsoft\\Bluetooth\\A2DP\\Settings",true);
 			// Empty text leaves the stored Bitpool unchanged.
 			if (comboBox9.Text != "")
 			{
@@ -924,20 +924,20 @@ namespace WMRom_Customizer
 			}
 			//Always ON
 			RegistryKey rkalwaysOn = Registry.LocalMachine;
-			RegistryKey sk2alwaysOn = rkalwaysOn.OpenSubKey("\\Comm\\ConnMgr\\Providers\\{7C4B7A38-5FF7-4bc1-80F6-5DA7870BB1AA}\\Connections", true);
-			if (rkalwaysOn.OpenSubKey("\\Comm\\ConnMgr\\Providers\\{7C4B7A38-5FF7-4bc1-80F6-5DA7870BB1AA}\\Connections", true)!= null)
+			RegistryKey sk2alwaysOn = rkalwaysOn.OpenSubKey("Comm\\ConnMgr\\Providers\\{7C4B7A38-5FF7-4bc1-80F6-5DA7870BB1AA}\\Connections", true);
+			if (rkalwaysOn.OpenSubKey("Comm\\ConnMgr\\Providers\\{7C4B7A38-5FF7-4bc1-80F6-5DA7870BB1AA}\\Connections", true)!= null)
 			{
 				// Every connection under the provider is cleared first, so at most one ends up
 				// with AlwaysOn set to 1: the one selected in listBox1, and only while checkBox11
 				// is checked.
 				foreach (string mySubKeyname in sk2alwaysOn.GetSubKeyNames())
 				{
-					RegistryKey skalwaysOn2 = sk2alwaysOn.OpenSubKey(@"\" + mySubKeyname, true);
+					RegistryKey skalwaysOn2 = sk2alwaysOn.OpenSubKey(mySubKeyname, true);
 					skalwaysOn2.SetValue("AlwaysOn", 0, RegistryValueKind.DWord);
 				}
 				if (checkBox11.Checked == true && listBox1.SelectedItem != null)
 				{
-					RegistryKey skalwaysOn = sk2alwaysOn.OpenSubKey(@"\"+ listBox1.SelectedItem.ToString(), true);
+					RegistryKey skalwaysOn = sk2alwaysOn.OpenSubKey(listBox1.SelectedItem.ToString(), true);
 					skalwaysOn.SetValue("AlwaysOn", 1, RegistryValueKind.DWord);
 				}
 			}	
@@ -945,9 +945,9 @@ namespace WMRom_Customizer
 		private void writeMiscTAB()
 		{
 			RegistryKey rk1 = Registry.CurrentUser;
-			if((rk1.OpenSubKey("\\ControlPanel\\Phone",true))!=null)
+			if((rk1.OpenSubKey("ControlPanel\\Phone",true))!=null)
 			{
-				RegistryKey sk1 = rk1.OpenSubKey("\\ControlPanel\\Phone",true);
+				RegistryKey sk1 = rk1.OpenSubKey("ControlPanel\\Phone",true);
 				if (CBSimContacts.Checked == false)
 				{
 					sk1.SetValue("ShowSIM", 0, RegistryValueKind.DWord);
@@ -957,7 +957,7 @@ namespace WMRom_Customizer
 					sk1.SetValue("ShowSIM", 1, RegistryValueKind.DWord);
 				}
 			}
-			RegistryKey rk2 = Registry.LocalMachine.OpenSubKey("\\Security\\Policies\\Policies",true);
+			RegistryKey rk2 = Registry.LocalMachine.OpenSubKey("Security\\Policies\\Policies",true);
 			if (checkBox16.Checked == true)
 			{
 				rk2.SetValue("0000101a", 1,RegistryValueKind.DWord);
@@ -967,10 +967,10 @@ namespace WMRom_Customizer
 				rk2.SetValue("0000101a", 0,RegistryValueKind.DWord);
 			}
 			RegistryKey rk3 = Registry.LocalMachine;
-			RegistryKey rk31 = rk3.OpenSubKey(@"\System\StorageManager\Profiles\MSFlash",true);
-			RegistryKey rk32 = rk3.OpenSubKey(@"\System\StorageManager\AutoLoad\EXT_FLASHDRV",true);
-			RegistryKey rk33 = rk3.OpenSubKey(@"\System\StorageManager\Profiles\EXT_FLASHDRV",true);
-			RegistryKey rk34 = rk3.OpenSubKey(@"\SOFTWARE\Drivers\MSYSEXT",true);
+			RegistryKey rk31 = rk3.OpenSubKey(@"System\StorageManager\Profiles\MSFlash",true);
+			RegistryKey rk32 = rk3.OpenSubKey(@"System\StorageManager\AutoLoad\EXT_FLASHDRV",true);
+			RegistryKey rk33 = rk3.OpenSubKey(@"System\StorageManager\Profiles\EXT_FLASHDRV",true);
+			RegistryKey rk34 = rk3.OpenSubKey(@"SOFTWARE\Drivers\MSYSEXT",true);
 			// Checking the box writes a full mount profile into three keys. Unchecking only hides
 			// the two EXT_FLASHDRV entries and clears MountAsROM, leaving the other values as they
 			// were written.
@@ -1007,7 +1007,7 @@ namespace WMRom_Customizer
 		}
 		private void writePIETAB()
 		{
-			RegistryKey rkNav = Registry.LocalMachine.OpenSubKey("\\Software\\Microsoft\\Internet Explorer\\Navigation",true);
+			RegistryKey rkNav = Registry.LocalMachine.OpenSubKey("Software\\Microsoft\\Internet Explorer\\Navigation",true);
 			if (checkBox7.Checked)
 			{
 				rkNav.SetValue("4-Way Nav", 0, RegistryValueKind.DWord);
@@ -1017,7 +1017,7 @@ namespace WMRom_Customizer
 				rkNav.SetValue("4-Way Nav", 1, RegistryValueKind.DWord);
 			}
 			RegistryKey rkMem1 = Registry.CurrentUser;
-			RegistryKey rkMem = rkMem1.OpenSubKey(@"\Software\Microsoft\Windows\CurrentVersion\Explorer\Shell Folders",true);
+			RegistryKey rkMem = rkMem1.OpenSubKey(@"Software\Microsoft\Windows\CurrentVersion\Explorer\Shell Folders",true);
 			if (comboBox7.Text == "SD Card")
 			{
 				// The three folders are created before the registry is pointed at them.
@@ -1148,7 +1148,7 @@ namespace WMRom_Customizer
 				// The last path segment is the file name. For example, "\My Documents\a.provxml"
 				// splits into "", "My Documents" and "a.provxml", so index Length-1 = 2 gives
 				// "a.provxml".
-				string[] filepath2 = Filepath1.Split('\\');
+				string[] filepath2 = Filepath1.Split('\\', '/');
 				int foldersplit = filepath2.Length;
 
 				// The chosen file is copied into \Windows under its own name and loaded from
