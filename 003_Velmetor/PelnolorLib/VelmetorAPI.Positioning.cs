@@ -18,7 +18,8 @@ namespace PelnolorLib
 		public event ConfigureGPS ConfigureGPS;
 
 		private readonly object scanLock = new object();
-		private readonly ManualResetEvent stopScan = new ManualResetEvent(false);
+		/// <summary>Set to end the current scanning thread (a new one per Start).</summary>
+		private ManualResetEvent stopScan = new ManualResetEvent(true);
 		private Thread scanThread;
 		private readonly ArrayList available = new ArrayList();
 		private ActiveType currentActive = ActiveType.None;
@@ -107,8 +108,9 @@ namespace PelnolorLib
 					available.Add(ActiveType.WiFi);
 					available.Add(ActiveType.GSM);
 				}
-				stopScan.Reset();
-				scanThread = new Thread(new ThreadStart(ScanLoop));
+				ManualResetEvent stop = new ManualResetEvent(false);
+				stopScan = stop;
+				scanThread = new Thread(delegate() { ScanLoop(stop); });
 				scanThread.IsBackground = true;
 				scanThread.Start();
 			}
@@ -116,7 +118,10 @@ namespace PelnolorLib
 			return true;
 		}
 
-		/// <summary>Stops scanning and waits for the scanning thread to end.</summary>
+		/// <summary>
+		/// Stops scanning. Waits a moment for the scanning thread, which ends by itself should it
+		/// be waiting for the UI thread.
+		/// </summary>
 		public void Stop()
 		{
 			lock (scanLock)
@@ -125,7 +130,7 @@ namespace PelnolorLib
 					return;
 				stopScan.Set();
 				if (scanThread != Thread.CurrentThread)
-					scanThread.Join();
+					scanThread.Join(1000);
 				scanThread = null;
 				currentActive = ActiveType.None;
 				lock (available)
@@ -134,23 +139,23 @@ namespace PelnolorLib
 			SetStatus("Stopped");
 		}
 
-		private void ScanLoop()
+		private void ScanLoop(ManualResetEvent stop)
 		{
 			do
 			{
-				Scan();
+				Scan(stop);
 			}
-			while (!stopScan.WaitOne(Math.Max(1, settings.LocationCheckFrequency) * 1000, false));
+			while (!stop.WaitOne(Math.Max(1, settings.LocationCheckFrequency) * 1000, false));
 		}
 
 		/// <summary>One pass over the sources in use.</summary>
-		private void Scan()
+		private void Scan(ManualResetEvent stop)
 		{
 			foreach (ActiveType source in AvailableOnDevice)
 			{
 				currentActive = source;
-				if (stopScan.WaitOne(500, false))
-					break;
+				if (stop.WaitOne(500, false))
+					return;
 			}
 			currentActive = ActiveType.None;
 			if (!lastLocation.IsValid)
