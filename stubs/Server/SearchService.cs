@@ -53,7 +53,8 @@ namespace Stubs.Server
         static bool Matches(string query, string text)
         {
             var words = query.ToLowerInvariant().Split(new[] { ' ', ',' }, StringSplitOptions.RemoveEmptyEntries);
-            return words.Length > 0 && words.All(w => text.ToLowerInvariant().Contains(w));
+            // A plural finds the singular too ("restaurants" finds "restaurant").
+            return words.Length > 0 && words.All(w => text.ToLowerInvariant().Contains(w.Length > 3 && w.EndsWith("s") ? w.Substring(0, w.Length - 1) : w));
         }
 
         /// <summary>Great-circle distance in metres.</summary>
