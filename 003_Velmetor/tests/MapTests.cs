@@ -82,6 +82,7 @@ namespace Velmetor.Tests
 		[Test]
 		public void TilesAreFetchedOnceThenDrawnFromTheCacheOnDisk()
 		{
+			Settings.MapStyle = 0;
 			int before = Tiles().Length;
 			MapForm form = NewMapForm("cache1", 14);
 			Until(() => Covered(form.Map));
@@ -181,6 +182,22 @@ namespace Velmetor.Tests
 			Assert.IsTrue((bool)Field(form, "locked"));
 			Assert.AreEqual(Lon + 0.001, form.Map.CenterGeoPoint.Longitude, 1e-9);
 			Assert.AreEqual(Lat + 0.001, form.Map.CenterGeoPoint.Latitude, 1e-9);
+		}
+
+		[Test]
+		public void MapOptionsKeepTheCacheSizeAndTopTilesAndPassThemToTheMap()
+		{
+			MapForm form = NewMapForm("cache6", 10);
+			Velmetor.SP.MapOptionsForm options = new Velmetor.SP.MapOptionsForm(api, form.Map);
+			Call(options, "MapOptionsForm_Load", options, EventArgs.Empty);
+			((ComboBox)Field(options, "tileCacheComboBox")).SelectedItem = 5;
+			((CheckBox)Field(options, "saveTopTilesCheckBox")).Checked = false;
+			Call(options, "MapOptionsForm_Closing", options, new CancelEventArgs());
+			Assert.AreEqual(5, Settings.TileCacheMB);
+			Assert.IsFalse(Settings.SaveTopTiles);
+			Assert.AreEqual(500, form.Map.mapTiles.tileCache.MaxCachedFiles);
+			Assert.IsFalse(form.Map.mapTiles.tileCache.SaveTopTiles);
+			Settings.SaveTopTiles = true;
 		}
 	}
 }
