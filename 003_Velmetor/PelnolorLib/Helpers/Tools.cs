@@ -43,12 +43,14 @@ namespace PelnolorLib.Helpers
 			return false;
 		}
 
-		/// <summary>Gives a form and all its controls the Smartphone font.</summary>
+		/// <summary>Gives all the controls of a form the Smartphone font (in their own style).</summary>
 		public static void SetFontsSP(Control form)
 		{
-			form.Font = new Font(FontFamily.GenericSansSerif, 8F, form.Font.Style);
 			foreach (Control c in form.Controls)
+			{
+				c.Font = new Font(FontFamily.GenericSansSerif, 8F, c.Font.Style);
 				SetFontsSP(c);
+			}
 		}
 
 		/// <summary>A new table with the entries of both (b's win where a key is in both).</summary>
