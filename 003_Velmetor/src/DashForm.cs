@@ -176,6 +176,8 @@ namespace Velmetor
 			MainMenu m = new MainMenu();
 			Menu = m;
 			Refresh();
+			// The threads below Invoke on this form at once: its window must exist (on Windows CE it does from the constructor).
+			CreateHandle();
 
 			Thread warmupThread = new Thread(new ThreadStart(Warmup));
 			warmupThread.Start();

@@ -14,8 +14,9 @@ namespace Velmetor
 		public event EventHandler Click;
 
 		/// <summary>
-		/// Shows the icon. hIcon is the native icon handle; where the platform cannot make an Icon
-		/// of it, the application icon is shown.
+		/// Shows the icon. hIcon is the native handle of the icon the dash loads, the application
+		/// icon (resource #32512, IDI_APPLICATION); Windows Forms shows that icon itself, as
+		/// SystemIcons.Application, since a native handle cannot be made an Icon under Mono.
 		/// </summary>
 		public void Add(IntPtr hIcon)
 		{
@@ -23,15 +24,8 @@ namespace Velmetor
 			{
 				icon = new System.Windows.Forms.NotifyIcon();
 				icon.Text = "Velmetor";
-				icon.Click += new EventHandler(icon_Click);
-			}
-			try
-			{
-				icon.Icon = Icon.FromHandle(hIcon);
-			}
-			catch (Exception)
-			{
 				icon.Icon = SystemIcons.Application;
+				icon.Click += new EventHandler(icon_Click);
 			}
 			icon.Visible = true;
 		}
