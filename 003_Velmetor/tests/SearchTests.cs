@@ -118,7 +118,7 @@ namespace Velmetor.Tests
 			double sum = 0;
 			foreach (Direction d in form.Route.Directions)
 				sum += d.Distance;
-			Assert.AreEqual(form.Route.TotalDistance, sum, 0.02);
+			Assert.AreEqual(sum.ToString("0.##", System.Globalization.CultureInfo.InvariantCulture) + " mile", form.Route.TotalDistance);
 			Assert.AreEqual("Botanic Gardens", Settings.LastDirectionToSearch);
 		}
 	}

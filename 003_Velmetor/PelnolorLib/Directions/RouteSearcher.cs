@@ -44,7 +44,7 @@ namespace PelnolorLib.Directions
 		{
 			XmlElement root = answer.DocumentElement;
 			Route r = new Route();
-			r.TotalDistance = double.Parse(root.GetAttribute("distance"), Invariant);
+			r.TotalDistance = root.GetAttribute("distance") + " mile";
 			r.TotalTime = int.Parse(root.GetAttribute("time"), Invariant);
 			foreach (XmlElement e in root.SelectNodes("step"))
 			{
