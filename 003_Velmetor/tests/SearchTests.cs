@@ -95,24 +95,29 @@ namespace Velmetor.Tests
 		}
 
 		[Test]
-		public void DirectionsFormGeocodesBothEndsAndFindsARouteFromStartToEnd()
+		public void DirectionsFormStartsAtMyLocationGeocodesTheDestinationAndFindsARouteFromStartToEnd()
 		{
-			DirectionsSearchForm form = new DirectionsSearchForm(new VelmetorAPI(new VelmetorAPISettings(), Mode.NormalPhone));
+			VelmetorAPI api = new VelmetorAPI(new VelmetorAPISettings(), Mode.NormalPhone);
+			foreach (FieldInfo f in typeof(VelmetorAPI).GetFields(BindingFlags.NonPublic | BindingFlags.Instance))
+				if (f.FieldType == typeof(Location))
+					f.SetValue(api, new Location(Lon, Lat, 20));	// a fix at George Square
+			DirectionsSearchForm form = new DirectionsSearchForm(api);
 			form.Show();
-			((TextBox)Field(form, "fromTextBox")).Text = "zeppelin hangar";
-			ComboBox from = (ComboBox)Field(form, "fromComboBox");
-			Until(() => from.Items.Count == 0);
-
-			((TextBox)Field(form, "fromTextBox")).Text = "Glasgow Cathedral";
-			((TextBox)Field(form, "toTextBox")).Text = "Botanic Gardens";
+			Assert.AreEqual("Current Location", ((ComboBox)Field(form, "fromComboBox")).Text);
+			((TextBox)Field(form, "toTextBox")).Text = "zeppelin hangar";
+			ComboBox to = (ComboBox)Field(form, "toComboBox");
 			MenuItem search = (MenuItem)Field(form, "searchMenuItem");
+			Until(() => to.Items.Count == 0);
+			Assert.IsFalse(search.Enabled);
+
+			((TextBox)Field(form, "toTextBox")).Text = "Botanic Gardens";
 			Until(() => search.Enabled);
 			search.PerformClick();
 			Until(() => form.Route != null);
 
 			Direction first = (Direction)form.Route.Directions[0], last = (Direction)form.Route.Directions[form.Route.Directions.Count - 1];
-			Assert.AreEqual(55.8631, first.Location.Latitude, 1e-6);
-			Assert.AreEqual(-4.2343, first.Location.Longitude, 1e-6);
+			Assert.AreEqual(Lat, first.Location.Latitude, 1e-6);
+			Assert.AreEqual(Lon, first.Location.Longitude, 1e-6);
 			Assert.AreEqual(55.8788, last.Location.Latitude, 1e-6);
 			Assert.AreEqual(-4.2895, last.Location.Longitude, 1e-6);
 			double sum = 0;
