@@ -14,7 +14,7 @@ namespace Stubs.Server
 {
     public class SearchService : IService
     {
-        public const string SearchHost = "local.live.com", DirectionsHost = "directions.velmetor.com";
+        public const string SearchHost = "local.mapvendor.example", DirectionsHost = "directions.mapvendor.example";
         const double MetresPerMile = 1609.344, MilesPerHour = 25;
         static readonly CultureInfo Inv = CultureInfo.InvariantCulture;
 

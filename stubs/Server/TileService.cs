@@ -1,5 +1,5 @@
 // STAND-IN for the map tile service that Velmetor's map (PelnolorLib.Mapping.MapTiles) fetches its
-// 256-pixel web-mercator tiles from: GET http://{r|a|h}{digit}.ortho.tiles.virtualearth.net/tiles/{style}{quadkey}.png
+// 256-pixel web-mercator tiles from: GET http://{r|a|h}{digit}.tiles.mapvendor.example/tiles/{style}{quadkey}.png
 // Each tile is drawn from its request: road = light ground with a labelled lat/lon grid drawn as
 // roads, satellite = dark green terrain, hybrid = terrain with the roads and labels; the tile's zoom,
 // x/y and style are written in its corner. Every request is logged to $STUB_LOG_DIR/tiles.log.
@@ -19,7 +19,7 @@ namespace Stubs.Server
         {
             Uri url = c.Request.Url;
             string file = Path.GetFileNameWithoutExtension(url.AbsolutePath);
-            if (!url.Host.EndsWith(".tiles.virtualearth.net") || !url.AbsolutePath.StartsWith("/tiles/") || file.Length < 2)
+            if (!url.Host.EndsWith(".tiles.mapvendor.example") || !url.AbsolutePath.StartsWith("/tiles/") || file.Length < 2)
                 return false;
             char style = file[0];
             string quadkey = file.Substring(1);

@@ -11,7 +11,7 @@ namespace PelnolorLib.Directions
 	/// </summary>
 	public class GeoCoderRequest : WebWorker
 	{
-		public const string ServiceUrl = "http://directions.velmetor.com/geocode.ashx";
+		public const string ServiceUrl = "http://directions.mapvendor.example/geocode.ashx";
 		private string query;
 		private int maxResults;
 		private GeoLocation[] locations = new GeoLocation[0];

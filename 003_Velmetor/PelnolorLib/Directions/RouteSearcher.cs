@@ -10,7 +10,7 @@ namespace PelnolorLib.Directions
 	/// </summary>
 	public class RouteSearcher : WebWorker
 	{
-		public const string ServiceUrl = "http://directions.velmetor.com/route.ashx";
+		public const string ServiceUrl = "http://directions.mapvendor.example/route.ashx";
 		private GeoLocation from, to;
 		private Route route;
 

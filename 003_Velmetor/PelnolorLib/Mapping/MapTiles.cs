@@ -91,7 +91,7 @@ namespace PelnolorLib.Mapping
 	public class MapTiles
 	{
 		/// <summary>{0} style letter (r, a, h), {1} server digit, {2} quadkey.</summary>
-		public static string TileUrl = "http://{0}{1}.ortho.tiles.virtualearth.net/tiles/{0}{2}.png?g=1";
+		public static string TileUrl = "http://{0}{1}.tiles.mapvendor.example/tiles/{0}{2}.png?g=1";
 		public TileCache tileCache;
 		/// <summary>Called on the worker thread when a tile has arrived.</summary>
 		internal event Action TileArrived;

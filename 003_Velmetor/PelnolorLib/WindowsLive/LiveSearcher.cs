@@ -11,7 +11,7 @@ namespace PelnolorLib.WindowsLive
 	/// </summary>
 	public class LiveSearcher : WebWorker
 	{
-		public const string ServiceUrl = "http://local.live.com/search.ashx";
+		public const string ServiceUrl = "http://local.mapvendor.example/search.ashx";
 		private string query;
 		private double latitude, longitude, radius;
 		private ArrayList results = new ArrayList();
