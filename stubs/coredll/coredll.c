@@ -137,3 +137,7 @@ int SetWindowTextW(void *, const void *) __attribute__((alias("SetWindowText")))
 uint32_t SendMessageW(void *, uint32_t, uintptr_t, intptr_t) __attribute__((alias("SendMessage")));
 uint32_t RegisterWindowMessageW(const void *) __attribute__((alias("RegisterWindowMessage")));
 int SystemParametersInfoW(uint32_t, uint32_t, void *, uint32_t) __attribute__((alias("SystemParametersInfo")));
+
+/* ---- Device stand-ins (H-POS): the GPS receiver's serial port, the Wi-Fi adapter and the phone's
+   radio, kept in stubs/Devices/devices.c. ---- */
+#include "../Devices/devices.c"

@@ -1,5 +1,5 @@
 using System;
-using System.IO.Ports;
+using PelnolorLib.Helpers;
 
 namespace NmeaParser
 {
@@ -37,32 +37,37 @@ namespace NmeaParser
 				int port = (int)order[i];
 				if (OnTryingPort != null)
 					OnTryingPort("COM" + port + ":", i + 1);
-				if (SpeaksNmea("COM" + port))
+				if (SpeaksNmea("COM" + port + ":"))
 					return port;
 			}
 			return -1;
 		}
 
+		/// <summary>Listens on the port (through the device's serial port) for a valid NMEA sentence.</summary>
 		private static bool SpeaksNmea(string portName)
 		{
+			IntPtr port = Native.OpenPort(portName, 4800);
+			if (port == IntPtr.Zero)
+				return false;
 			try
 			{
-				using (SerialPort sp = new SerialPort(portName, 4800))
+				NmeaReader reader = new NmeaReader();
+				byte[] buffer = new byte[256];
+				DateTime end = DateTime.Now.AddMilliseconds(ListenTime);
+				while (DateTime.Now < end)
 				{
-					sp.ReadTimeout = ListenTime;
-					sp.Open();
-					DateTime end = DateTime.Now.AddMilliseconds(ListenTime);
-					while (DateTime.Now < end)
-					{
-						if (sp.ReadLine().StartsWith("$GP"))
-							return true;
-					}
+					int n = Native.ReadPort(port, buffer);
+					if (n < 0)
+						return false;
+					if (reader.Add(buffer, n))
+						return true;
 				}
+				return false;
 			}
-			catch (Exception)
+			finally
 			{
+				Native.ClosePort(port);
 			}
-			return false;
 		}
 	}
 }
