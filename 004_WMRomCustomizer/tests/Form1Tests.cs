@@ -37,6 +37,7 @@ namespace WMRom_Customizer.Tests
 		[OneTimeTearDown]
 		public void Clean()
 		{
+			DeviceRegistry.Seed(true);
 			Directory.Delete(Logs, true);
 		}
 
