@@ -315,7 +315,7 @@ namespace PelnolorLib
 			if (sources.Contains(ActiveType.GSM))
 			{
 				currentActive = ActiveType.GSM;
-				Hashtable cells = Native.ScanCells(radio, false);
+				Hashtable cells = Native.ScanCells(radio, settings.AttemptMemoryRead);
 				if (cells != null)
 					cellTowersFromScan = cells;
 				if (stop.WaitOne(ScanTime, false))

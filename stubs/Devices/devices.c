@@ -18,7 +18,7 @@
                      first; without the file the device has no phone
    Every request is recorded in $STUB_LOG_DIR/coredll.log. */
 #include <unistd.h>
-#include <ctype.h>
+#include <dirent.h>
 
 #define INVALID_HANDLE ((void *)(intptr_t)-1)
 #define PORT_HANDLE 0x5000
@@ -131,6 +131,60 @@ int CloseHandle(void *h)
 		if (p->f)
 			fclose(p->f);
 		p->open = 0;
+	}
+	return 1;
+}
+
+/* DEVMGR_DEVICE_INFORMATION; the ports are the files COMn.nmea, the driver key names a GPS
+   receiver (a file with sentences) or a plain serial port (an empty file). */
+struct devinfo {
+	uint32_t size;
+	void *device, *parent;
+	uint16_t legacy[6], key[260], name[260], bus[260];
+};
+static DIR *port_dir;
+
+static void wide(uint16_t *to, const char *from, size_t n)
+{
+	size_t i = 0;
+	for (; from[i] && i < n - 1; i++) to[i] = (uint16_t)from[i];
+	to[i] = 0;
+}
+
+int FindNextDevice(void *h, struct devinfo *info)
+{
+	struct dirent *e;
+	char path[1024], b[64];
+	int index;
+	struct stat st;
+	while (h == (void *)&port_dir && port_dir && (e = readdir(port_dir)))
+		if (sscanf(e->d_name, "COM%d.nm%2s", &index, b) == 2 && !strcmp(b, "ea") && index >= 0 && index < 10) {
+			snprintf(b, sizeof b, "COM%d:", index);
+			wide(info->legacy, b, 6);
+			stat(device_file(e->d_name, path, sizeof path), &st);
+			wide(info->key, st.st_size ? "Drivers\\BuiltIn\\GPS" : "Drivers\\BuiltIn\\Serial", 260);
+			snprintf(b, sizeof b, "$device\\COM%d", index);
+			wide(info->name, b, 260);
+			record("FindNextDevice COM%d:", index);
+			return 1;
+		}
+	return 0;
+}
+
+void *FindFirstDevice(int search, const void *param, struct devinfo *info)
+{
+	char path[1024];
+	if (port_dir)
+		closedir(port_dir);
+	port_dir = opendir(device_file("", path, sizeof path));
+	return FindNextDevice(&port_dir, info) ? (void *)&port_dir : INVALID_HANDLE;
+}
+
+int FindClose(void *h)
+{
+	if (h == (void *)&port_dir && port_dir) {
+		closedir(port_dir);
+		port_dir = 0;
 	}
 	return 1;
 }

@@ -1,39 +1,53 @@
+using System;
 using System.Collections;
+using System.Runtime.InteropServices;
+using System.Text;
 using System.Windows.Forms;
-using Microsoft.Win32;
 
 namespace PelnolorLib.Helpers
 {
-	/// <summary>The device's serial ports, from the active drivers in the device registry.</summary>
+	/// <summary>The device's serial ports, as the device manager lists them.</summary>
 	public class PortHelper
 	{
-		/// <summary>ComPortDetails of every active "COMn:" driver, by name.</summary>
+		private const int DeviceSearchByLegacyName = 0;
+
+		[DllImport("coredll.dll", CharSet = CharSet.Unicode)]
+		private static extern IntPtr FindFirstDevice(int searchType, string searchParam, byte[] info);
+		[DllImport("coredll.dll")]
+		private static extern bool FindNextDevice(IntPtr h, byte[] info);
+		[DllImport("coredll.dll")]
+		private static extern bool FindClose(IntPtr h);
+
+		/// <summary>
+		/// ComPortDetails of every active "COMn:" device, by name; the description is the last part
+		/// of its driver key.
+		/// </summary>
 		public static ArrayList ListPorts()
 		{
 			SortedList found = new SortedList();
-			using (RegistryKey active = Registry.LocalMachine.OpenSubKey("Drivers\\Active"))
+			// DEVMGR_DEVICE_INFORMATION: dwSize, hDevice, hParentDevice, szLegacyName[6],
+			// szDeviceKey[MAX_PATH], szDeviceName[MAX_PATH], szBusName[MAX_PATH].
+			int legacy = 3 * IntPtr.Size, key = legacy + 12;
+			byte[] info = new byte[key + 3 * 520 + 8];
+			BitConverter.GetBytes(info.Length).CopyTo(info, 0);
+			IntPtr h = FindFirstDevice(DeviceSearchByLegacyName, "COM*", info);
+			if (h == new IntPtr(-1))
+				return new ArrayList();
+			do
 			{
-				if (active == null)
-					return new ArrayList();
-				foreach (string sub in active.GetSubKeyNames())
-				{
-					using (RegistryKey k = active.OpenSubKey(sub))
-					{
-						string name = k.GetValue("Name") as string;
-						if (name == null || !name.StartsWith("COM"))
-							continue;
-						string driver = k.GetValue("Key") as string ?? "";
-						string description = driver.Substring(driver.LastIndexOf('\\') + 1);
-						using (RegistryKey d = Registry.LocalMachine.OpenSubKey(driver))
-						{
-							if (d != null && d.GetValue("FriendlyName") is string)
-								description = (string)d.GetValue("FriendlyName");
-						}
-						found[name] = new ComPortDetails(name, description);
-					}
-				}
+				string name = Text(info, legacy, 6);
+				string driver = Text(info, key, 260);
+				found[name] = new ComPortDetails(name, driver.Substring(driver.LastIndexOf('\\') + 1));
 			}
+			while (FindNextDevice(h, info));
+			FindClose(h);
 			return new ArrayList(found.Values);
+		}
+
+		private static string Text(byte[] b, int at, int length)
+		{
+			string s = Encoding.Unicode.GetString(b, at, length * 2);
+			return s.IndexOf('\0') < 0 ? s : s.Substring(0, s.IndexOf('\0'));
 		}
 
 		/// <summary>
