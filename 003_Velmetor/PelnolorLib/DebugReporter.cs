@@ -1,5 +1,7 @@
 using System;
 using System.Collections;
+using System.Globalization;
+using System.Text;
 using System.Threading;
 
 namespace PelnolorLib
@@ -50,7 +52,8 @@ namespace PelnolorLib
 		{
 			try
 			{
-				Upload(scan, trueLocation);
+				if (!cancelRequested)
+					Upload(scan, trueLocation);
 				if (cancelRequested)
 					api.OnUIThread(Cancelled, false, this, EventArgs.Empty);
 				else
@@ -62,12 +65,20 @@ namespace PelnolorLib
 			}
 		}
 
-		/// <summary>Sends the report to the server.</summary>
+		/// <summary>
+		/// Sends the report to the server: the true position (lat, lon, radius) as fields and one
+		/// line per scanned transmitter (id, signal).
+		/// </summary>
 		private void Upload(Hashtable scan, Location trueLocation)
 		{
-			if (api.Settings.WorkOffline)
-				throw new VelmetorAPIException("Working offline");
-			throw new VelmetorAPIException("debug reports are not available");
+			StringBuilder lines = new StringBuilder();
+			if (scan != null)
+				foreach (DictionaryEntry e in scan)
+					lines.Append(string.Format(CultureInfo.InvariantCulture, "{0}\t{1}\n", e.Key, e.Value));
+			api.Post("debug", lines.ToString(), false,
+				"lat", trueLocation.Latitude.ToString("R", CultureInfo.InvariantCulture),
+				"lon", trueLocation.Longitude.ToString("R", CultureInfo.InvariantCulture),
+				"radius", trueLocation.Radius.ToString("R", CultureInfo.InvariantCulture));
 		}
 	}
 }

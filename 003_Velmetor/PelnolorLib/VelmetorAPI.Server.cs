@@ -1,13 +1,21 @@
 using System;
+using System.Collections;
+using System.Globalization;
 using System.IO;
 using System.Net;
 using System.Text;
 using System.Threading;
 using System.Windows.Forms;
+using PelnolorLib.BusinessObjects;
 
 namespace PelnolorLib
 {
-	/// <summary>The server services: account, sync, buddies, Work Offline.</summary>
+	/// <summary>
+	/// The server services: account, sync, position, buddies, Work Offline. Each exchange is a POST
+	/// to Settings.ServerUrl + a service name, its fields in the query string and any lines in the
+	/// body (tab-separated text, invariant culture); the server answers in the same plain text, or
+	/// with an error status whose body says why.
+	/// </summary>
 	public partial class VelmetorAPI
 	{
 		/// <summary>Sync progress text (may be raised on the sync thread).</summary>
@@ -17,12 +25,18 @@ namespace PelnolorLib
 		public event SyncStarted SyncStarted;
 		/// <summary>(success), raised on the UI thread.</summary>
 		public event SyncFinished SyncFinished;
+		/// <summary>The visible users inside the request rectangle (raised on the polling thread).</summary>
 		public event BuddiesFound BuddiesFound;
 
 		private readonly DebugReporter debugReporter;
 		private Thread syncThread;
 		private volatile bool syncCancelled;
+		private volatile HttpWebRequest syncRequest;
 		private readonly double[] requestRect = new double[4];
+		private Thread buddyThread;
+		private readonly AutoResetEvent buddyWake = new AutoResetEvent(false);
+		/// <summary>The server shows this user as visible (a position was sent since the last hide).</summary>
+		private bool visibleOnServer;
 
 		/// <summary>While set, no server call is made. Kept in the settings.</summary>
 		public bool WorkOffline
@@ -41,7 +55,10 @@ namespace PelnolorLib
 			get { return debugReporter; }
 		}
 
-		/// <summary>The visible map area (top-left and bottom-right corners) that buddy and geotag requests cover.</summary>
+		/// <summary>
+		/// The visible map area (top-left and bottom-right corners) that buddy and geotag requests
+		/// cover. The first call starts the buddy polling; each call asks again at once.
+		/// </summary>
 		public void SetRequestRect(double topLeftLat, double topLeftLon, double bottomRightLat, double bottomRightLon)
 		{
 			lock (requestRect)
@@ -50,13 +67,26 @@ namespace PelnolorLib
 				requestRect[1] = topLeftLon;
 				requestRect[2] = bottomRightLat;
 				requestRect[3] = bottomRightLon;
+				if (buddyThread == null)
+				{
+					buddyThread = new Thread(new ThreadStart(BuddyLoop));
+					buddyThread.IsBackground = true;
+					buddyThread.Start();
+				}
 			}
+			buddyWake.Set();
 		}
 
 		/// <summary>True while located access points or cells wait to be uploaded.</summary>
 		public bool IsSyncNeeded()
 		{
-			return wifiApsLocatedThisSession + cellsLocatedThisSession > 0;
+			string located = BPlusWiFiDatabase.GetLocatedFileName();
+			return HasData(located) || HasData(located + ".sync");
+		}
+
+		private static bool HasData(string file)
+		{
+			return File.Exists(file) && new FileInfo(file).Length > 0;
 		}
 
 		/// <summary>
@@ -77,6 +107,9 @@ namespace PelnolorLib
 		public void CancelSync()
 		{
 			syncCancelled = true;
+			HttpWebRequest request = syncRequest;
+			if (request != null)
+				request.Abort();
 		}
 
 		private void Sync(string accessPointFile)
@@ -90,10 +123,12 @@ namespace PelnolorLib
 				if (settings.WorkOffline)
 					throw new VelmetorAPIException("Working offline");
 				success = DoSync(accessPointFile);
+				if (!success)
+					SyncStatus(0, "Sync cancelled");
 			}
 			catch (Exception e)
 			{
-				SyncStatus(0, "Sync failed: " + e.Message);
+				SyncStatus(0, syncCancelled ? "Sync cancelled" : "Sync failed: " + e.Message);
 			}
 			finally
 			{
@@ -102,12 +137,45 @@ namespace PelnolorLib
 			}
 		}
 
-		/// <summary>The exchange with the server. Returns true when complete.</summary>
+		/// <summary>
+		/// The exchange with the server: uploads what was located since the last sync (kept aside
+		/// in a .sync file until the server has it), then replaces the access-point file with the
+		/// server's locations. Returns true when complete, false when cancelled.
+		/// </summary>
 		private bool DoSync(string accessPointFile)
 		{
+			string located = BPlusWiFiDatabase.GetLocatedFileName();
+			string pending = located + ".sync";
+			if (File.Exists(located))
+			{
+				File.Move(located, pending + ".new");
+				File.AppendAllText(pending, File.ReadAllText(pending + ".new"));
+				File.Delete(pending + ".new");
+			}
+			string upload = File.Exists(pending) ? File.ReadAllText(pending) : "";
 			if (syncCancelled)
 				return false;
-			throw new VelmetorAPIException("sync is not available");
+			SyncStatus(10, "Uploading " + Lines(upload) + " located");
+			Post("aps/upload", upload, true);
+			File.Delete(pending);
+			if (syncCancelled)
+				return false;
+			SyncStatus(50, "Downloading locations");
+			string locations = Post("aps/download", null, true);
+			if (syncCancelled)
+				return false;
+			SyncStatus(90, "Saving locations");
+			File.WriteAllText(accessPointFile + ".new", locations);
+			if (File.Exists(accessPointFile))
+				File.Delete(accessPointFile);
+			File.Move(accessPointFile + ".new", accessPointFile);
+			SyncStatus(100, "Sync complete: " + Lines(locations) + " locations");
+			return true;
+		}
+
+		private static int Lines(string text)
+		{
+			return text.Split(new char[] { '\n' }, StringSplitOptions.RemoveEmptyEntries).Length;
 		}
 
 		private void SyncStatus(int percent, string message)
@@ -118,16 +186,170 @@ namespace PelnolorLib
 				SyncStatusChanged(message);
 		}
 
+		/// <summary>
+		/// One exchange with the server, as the settings' user: fields (name, value, ...) in the
+		/// query string, body as the request's text. Throws VelmetorAPIException when working
+		/// offline (no call is made) and with the server's reason when it refuses.
+		/// </summary>
+		internal string Post(string service, string body, bool isSync, params string[] fields)
+		{
+			if (settings.WorkOffline)
+				throw new VelmetorAPIException("Working offline");
+			StringBuilder url = new StringBuilder(settings.ServerUrl + service + "?user=" + Uri.EscapeDataString(settings.User)
+				+ "&password=" + Uri.EscapeDataString(settings.Password));
+			for (int i = 0; i < fields.Length; i += 2)
+				url.Append("&" + fields[i] + "=" + Uri.EscapeDataString(fields[i + 1] ?? ""));
+			HttpWebRequest request = (HttpWebRequest)WebRequest.Create(url.ToString());
+			request.Method = "POST";
+			request.Timeout = 10000;
+			request.ContentType = "text/plain; charset=utf-8";
+			if (isSync)
+				syncRequest = request;
+			try
+			{
+				byte[] data = Encoding.UTF8.GetBytes(body ?? "");
+				request.ContentLength = data.Length;
+				using (Stream s = request.GetRequestStream())
+					s.Write(data, 0, data.Length);
+				using (HttpWebResponse response = (HttpWebResponse)request.GetResponse())
+				using (StreamReader reader = new StreamReader(response.GetResponseStream(), Encoding.UTF8))
+					return reader.ReadToEnd();
+			}
+			catch (WebException e)
+			{
+				if (e.Response == null)
+					throw new VelmetorAPIException("Unable to contact the Velmetor server (" + e.Message + ")", e);
+				using (StreamReader reader = new StreamReader(e.Response.GetResponseStream(), Encoding.UTF8))
+					throw new VelmetorAPIException(reader.ReadToEnd(), e);
+			}
+			finally
+			{
+				if (isSync)
+					syncRequest = null;
+			}
+		}
+
+		private static string F(double d)
+		{
+			return d.ToString("R", CultureInfo.InvariantCulture);
+		}
+
+		/// <summary>
+		/// Called at each new location: with Appear Visible on, the position goes to the server;
+		/// turned off, the server is told once to hide the user. Nothing while offline.
+		/// </summary>
+		partial void OnNewLocation(Location loc)
+		{
+			if (settings.WorkOffline || settings.User == "" || (!settings.LocationTrackingEnabled && !visibleOnServer))
+				return;
+			try
+			{
+				if (!settings.LocationTrackingEnabled)
+				{
+					Post("hide", null, false);
+					visibleOnServer = false;
+				}
+				else if (loc.IsValid)
+				{
+					Post("position", null, false, "lat", F(loc.Latitude), "lon", F(loc.Longitude),
+						"radius", F(loc.Radius), "time", loc.TimeTicks.ToString(CultureInfo.InvariantCulture));
+					visibleOnServer = true;
+					if (TrackerNotification != null)
+						TrackerNotification("Status: Location sent " + DateTime.Now.ToShortTimeString());
+				}
+			}
+			catch (Exception e)
+			{
+				SetStatus("Location not sent: " + e.Message);
+			}
+		}
+
+		/// <summary>
+		/// Asks for the visible users inside the request rectangle each LocationCheckFrequency
+		/// seconds and at each new rectangle, while BuddyCheckingEnabled and online.
+		/// </summary>
+		private void BuddyLoop()
+		{
+			while (true)
+			{
+				buddyWake.WaitOne(Math.Max(1, settings.LocationCheckFrequency) * 1000, false);
+				if (!settings.BuddyCheckingEnabled || settings.WorkOffline || settings.User == "")
+					continue;
+				try
+				{
+					UserInfo[] buddies = GetBuddies();
+					if (buddies.Length > 0 && BuddiesFound != null)
+						BuddiesFound(buddies);
+				}
+				catch (Exception e)
+				{
+					SetStatus("Buddies not updated: " + e.Message);
+				}
+			}
+		}
+
+		/// <summary>Answer lines: user, lat, lon, radius, time ticks, phone, e-mail.</summary>
+		private UserInfo[] GetBuddies()
+		{
+			string[] rect = new string[4];
+			lock (requestRect)
+				for (int i = 0; i < 4; i++)
+					rect[i] = F(requestRect[i]);
+			string answer = Post("buddies", null, false, "top", rect[0], "left", rect[1], "bottom", rect[2], "right", rect[3]);
+			ArrayList users = new ArrayList();
+			foreach (string line in answer.Split(new char[] { '\n' }, StringSplitOptions.RemoveEmptyEntries))
+			{
+				string[] f = line.TrimEnd('\r').Split('\t');
+				UserInfo user = new UserInfo();
+				user.UserName = f[0];
+				user.Location = new Location(double.Parse(f[2], CultureInfo.InvariantCulture), double.Parse(f[1], CultureInfo.InvariantCulture),
+					double.Parse(f[3], CultureInfo.InvariantCulture), long.Parse(f[4], CultureInfo.InvariantCulture));
+				user.PhoneNumber = f[5];
+				user.Email = f[6] == "" ? null : f[6];
+				user.Radius = lastLocation.IsValid ? Distance(lastLocation, user.Location) : 0;
+				users.Add(user);
+			}
+			return (UserInfo[])users.ToArray(typeof(UserInfo));
+		}
+
+		/// <summary>Great-circle distance in metres.</summary>
+		private static double Distance(Location a, Location b)
+		{
+			double r = Math.PI / 180;
+			double h = Math.Pow(Math.Sin((b.Latitude - a.Latitude) * r / 2), 2)
+				+ Math.Cos(a.Latitude * r) * Math.Cos(b.Latitude * r) * Math.Pow(Math.Sin((b.Longitude - a.Longitude) * r / 2), 2);
+			return 2 * 6371000 * Math.Asin(Math.Sqrt(h));
+		}
+
 		/// <summary>Checks an existing account with the server; when accepted, the settings keep it (saved).</summary>
 		public AuthenticateResponse Authenticate(string user, string password)
 		{
-			return new AuthenticateResponse(false, "Account checks are not available");
+			return Account("account/check", user, password, null, null);
 		}
 
 		/// <summary>Creates an account on the server; when created, the settings keep it (saved).</summary>
 		public AuthenticateResponse CreateAccount(string user, string password, string email, string phoneNumber)
 		{
-			return new AuthenticateResponse(false, "Account creation is not available");
+			return Account("account/create", user, password, email, phoneNumber);
+		}
+
+		private AuthenticateResponse Account(string service, string user, string password, string email, string phoneNumber)
+		{
+			string oldUser = settings.User, oldPassword = settings.Password;
+			settings.User = user;
+			settings.Password = password;
+			try
+			{
+				string answer = Post(service, null, false, "email", email, "phone", phoneNumber);
+				settings.Save();
+				return new AuthenticateResponse(true, answer);
+			}
+			catch (VelmetorAPIException e)
+			{
+				settings.User = oldUser;
+				settings.Password = oldPassword;
+				return new AuthenticateResponse(false, e.Message);
+			}
 		}
 
 		/// <summary>Tells the user why an account check was refused.</summary>
