@@ -6,8 +6,8 @@ using PelnolorLib.Helpers;
 
 namespace Velmetor.SP {
 	/// <summary>
-	/// The Velmetor account (user name and password) on the phone. Done keeps the values in the
-	/// API settings.
+	/// The Velmetor account (user name and password) on the phone. Done checks the account with the
+	/// server; the API settings keep it once accepted.
 	/// </summary>
 	public class AccountForm : System.Windows.Forms.Form {
 		private System.Windows.Forms.MainMenu mainMenu1;
@@ -110,10 +110,10 @@ namespace Velmetor.SP {
 		#endregion
 
 		private void doneMenuItem_Click(object sender, System.EventArgs e) {
-			api.Settings.User = userTextBox.Text;
-			api.Settings.Password = passwordTextBox.Text;
-			api.Settings.Save();
-			DialogResult = DialogResult.OK;
+			AuthenticateResponse response = api.Authenticate(userTextBox.Text, passwordTextBox.Text);
+			api.ProcessAuthenticationGUIHelper(response);
+			if (response.Authenticated)
+				DialogResult = DialogResult.OK;
 		}
 
 		private void cancelMenuItem_Click(object sender, System.EventArgs e) {

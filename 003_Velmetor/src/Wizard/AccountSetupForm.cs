@@ -7,7 +7,8 @@ namespace Velmetor.Wizard
 {
 	/// <summary>
 	/// Shown at start-up while no account is set: the user name and password of the Velmetor
-	/// account. OK keeps them in the API settings; Skip leaves them empty.
+	/// account, or a new account with its e-mail and phone number (given to buddies). OK creates or
+	/// checks the account with the server, which the API settings then keep; Skip leaves them empty.
 	/// </summary>
 	public class AccountSetupForm : System.Windows.Forms.Form
 	{
@@ -16,6 +17,12 @@ namespace Velmetor.Wizard
 		private System.Windows.Forms.TextBox userTextBox;
 		private System.Windows.Forms.Label passwordLabel;
 		private System.Windows.Forms.TextBox passwordTextBox;
+		private System.Windows.Forms.CheckBox newAccountCheckBox;
+		private System.Windows.Forms.Panel newAccountPanel;
+		private System.Windows.Forms.Label emailLabel;
+		private System.Windows.Forms.TextBox emailTextBox;
+		private System.Windows.Forms.Label phoneLabel;
+		private System.Windows.Forms.TextBox phoneTextBox;
 		private System.Windows.Forms.MainMenu mainMenu1;
 		private System.Windows.Forms.MenuItem okMenuItem;
 		private System.Windows.Forms.MenuItem skipMenuItem;
@@ -42,6 +49,12 @@ namespace Velmetor.Wizard
 			this.userTextBox = new System.Windows.Forms.TextBox();
 			this.passwordLabel = new System.Windows.Forms.Label();
 			this.passwordTextBox = new System.Windows.Forms.TextBox();
+			this.newAccountCheckBox = new System.Windows.Forms.CheckBox();
+			this.newAccountPanel = new System.Windows.Forms.Panel();
+			this.emailLabel = new System.Windows.Forms.Label();
+			this.emailTextBox = new System.Windows.Forms.TextBox();
+			this.phoneLabel = new System.Windows.Forms.Label();
+			this.phoneTextBox = new System.Windows.Forms.TextBox();
 			this.mainMenu1 = new System.Windows.Forms.MainMenu();
 			this.okMenuItem = new System.Windows.Forms.MenuItem();
 			this.skipMenuItem = new System.Windows.Forms.MenuItem();
@@ -77,6 +90,48 @@ namespace Velmetor.Wizard
 			this.passwordTextBox.Size = new System.Drawing.Size(224, 21);
 			this.passwordTextBox.TabIndex = 1;
 			// 
+			// newAccountCheckBox
+			// 
+			this.newAccountCheckBox.Checked = true;
+			this.newAccountCheckBox.Location = new System.Drawing.Point(8, 156);
+			this.newAccountCheckBox.Size = new System.Drawing.Size(224, 20);
+			this.newAccountCheckBox.TabIndex = 2;
+			this.newAccountCheckBox.Text = "Create a new account";
+			this.newAccountCheckBox.CheckStateChanged += new System.EventHandler(this.newAccountCheckBox_CheckStateChanged);
+			// 
+			// newAccountPanel
+			// 
+			this.newAccountPanel.Controls.Add(this.emailLabel);
+			this.newAccountPanel.Controls.Add(this.emailTextBox);
+			this.newAccountPanel.Controls.Add(this.phoneLabel);
+			this.newAccountPanel.Controls.Add(this.phoneTextBox);
+			this.newAccountPanel.Location = new System.Drawing.Point(0, 176);
+			this.newAccountPanel.Size = new System.Drawing.Size(240, 56);
+			// 
+			// emailLabel
+			// 
+			this.emailLabel.Location = new System.Drawing.Point(8, 4);
+			this.emailLabel.Size = new System.Drawing.Size(80, 20);
+			this.emailLabel.Text = "E-mail:";
+			// 
+			// emailTextBox
+			// 
+			this.emailTextBox.Location = new System.Drawing.Point(88, 2);
+			this.emailTextBox.Size = new System.Drawing.Size(144, 21);
+			this.emailTextBox.TabIndex = 3;
+			// 
+			// phoneLabel
+			// 
+			this.phoneLabel.Location = new System.Drawing.Point(8, 30);
+			this.phoneLabel.Size = new System.Drawing.Size(80, 20);
+			this.phoneLabel.Text = "Phone:";
+			// 
+			// phoneTextBox
+			// 
+			this.phoneTextBox.Location = new System.Drawing.Point(88, 28);
+			this.phoneTextBox.Size = new System.Drawing.Size(144, 21);
+			this.phoneTextBox.TabIndex = 4;
+			// 
 			// mainMenu1
 			// 
 			this.mainMenu1.MenuItems.Add(this.skipMenuItem);
@@ -100,6 +155,8 @@ namespace Velmetor.Wizard
 			this.Controls.Add(this.userTextBox);
 			this.Controls.Add(this.passwordLabel);
 			this.Controls.Add(this.passwordTextBox);
+			this.Controls.Add(this.newAccountCheckBox);
+			this.Controls.Add(this.newAccountPanel);
 			this.Menu = this.mainMenu1;
 			this.Text = "Account Setup";
 
@@ -108,10 +165,17 @@ namespace Velmetor.Wizard
 
 		private void okMenuItem_Click(object sender, System.EventArgs e)
 		{
-			api.Settings.User = userTextBox.Text;
-			api.Settings.Password = passwordTextBox.Text;
-			api.Settings.Save();
-			DialogResult = DialogResult.OK;
+			AuthenticateResponse response = newAccountCheckBox.Checked
+				? api.CreateAccount(userTextBox.Text, passwordTextBox.Text, emailTextBox.Text, phoneTextBox.Text)
+				: api.Authenticate(userTextBox.Text, passwordTextBox.Text);
+			api.ProcessAuthenticationGUIHelper(response);
+			if (response.Authenticated)
+				DialogResult = DialogResult.OK;
+		}
+
+		private void newAccountCheckBox_CheckStateChanged(object sender, System.EventArgs e)
+		{
+			newAccountPanel.Enabled = newAccountCheckBox.Checked;
 		}
 
 		private void skipMenuItem_Click(object sender, System.EventArgs e)
