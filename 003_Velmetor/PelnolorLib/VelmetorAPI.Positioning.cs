@@ -340,7 +340,7 @@ namespace PelnolorLib
 					if (position != null)
 					{
 						SetStatus("Located by WiFi and cells");
-						NewLocation(position, heading, "WiFi and cells");
+						NewLocation(position, heading, "WiFi/cells");
 					}
 					else
 						SetStatus("Waiting for location");
@@ -370,7 +370,7 @@ namespace PelnolorLib
 			LocationUpdated handler = LocationUpdated;
 			if (handler != null)
 				handler(location);
-			string text = "Status: " + (settings.LocationTrackingEnabled ? "Enabled" : "Disabled") + ", located by " + source;
+			string text = "Status: " + (settings.LocationTrackingEnabled ? "Enabled" : "Disabled") + " (" + source + ")";
 			if (text != tracker && TrackerNotification != null)
 				TrackerNotification(text);
 			tracker = text;
