@@ -146,12 +146,12 @@ namespace PelnolorLib
 		{
 			string located = BPlusWiFiDatabase.GetLocatedFileName();
 			string pending = located + ".sync";
-			if (File.Exists(located))
-			{
-				File.Move(located, pending + ".new");
-				File.AppendAllText(pending, File.ReadAllText(pending + ".new"));
-				File.Delete(pending + ".new");
-			}
+			lock (typeof(BPlusWiFiDatabase))
+				if (File.Exists(located))
+				{
+					File.AppendAllText(pending, File.ReadAllText(located));
+					File.Delete(located);
+				}
 			string upload = File.Exists(pending) ? File.ReadAllText(pending) : "";
 			if (syncCancelled)
 				return false;
@@ -254,8 +254,6 @@ namespace PelnolorLib
 					Post("position", null, false, "lat", F(loc.Latitude), "lon", F(loc.Longitude),
 						"radius", F(loc.Radius), "time", loc.TimeTicks.ToString(CultureInfo.InvariantCulture));
 					visibleOnServer = true;
-					if (TrackerNotification != null)
-						TrackerNotification("Status: Location sent " + DateTime.Now.ToShortTimeString());
 				}
 			}
 			catch (Exception e)

@@ -60,8 +60,7 @@ namespace Velmetor.Tests
 		static void Fix(VelmetorAPI api, double lat, double lon)
 		{
 			MethodInfo m = typeof(VelmetorAPI).GetMethod("NewLocation", BindingFlags.NonPublic | BindingFlags.Instance);
-			object[] args = m.GetParameters().Length == 1 ? new object[] { new Location(lon, lat, 20) } : new object[] { new Location(lon, lat, 20), 0.0 };
-			m.Invoke(api, args);
+			m.Invoke(api, new object[] { new Location(lon, lat, 20), 0.0, "GPS" }.Take(m.GetParameters().Length).ToArray());
 		}
 
 		/// <summary>Runs a sync to the end and returns the events: started, the progress values, then finished(success).</summary>
