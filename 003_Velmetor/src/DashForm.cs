@@ -505,7 +505,17 @@ namespace Velmetor
 				trackerStatusLabel.Text = "Tracker Status: Disabled";
 			}
 
-			if (velmetorAPI.Settings.User == "")
+			// A first run goes through the setup wizard, whose account step stands in for the
+			// account setup below; the wizard's last screen may ask for a sync.
+			if (RunWizard)
+			{
+				bool sync;
+				Wizard.Wizard.Run(velmetorAPI, out sync);
+				RunWizard = false;
+				if (sync)
+					syncButton_Click(this, EventArgs.Empty);
+			}
+			else if (velmetorAPI.Settings.User == "")
 			{
 				Wizard.AccountSetupForm asf = new Velmetor.Wizard.AccountSetupForm(velmetorAPI);
 				asf.ShowDialog();

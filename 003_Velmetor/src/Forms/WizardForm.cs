@@ -88,9 +88,13 @@ namespace Velmetor.Forms
 		}
 		#endregion
 
-		/// <summary>Called before the step closes with Next; a step keeps its values here.</summary>
-		protected virtual void OnNext()
+		/// <summary>
+		/// Called before the step closes with Next; a step keeps its values here, or returns false
+		/// to stay open.
+		/// </summary>
+		protected virtual bool OnNext()
 		{
+			return true;
 		}
 
 		private void backMenuItem_Click(object sender, System.EventArgs e)
@@ -102,7 +106,8 @@ namespace Velmetor.Forms
 
 		private void nextMenuItem_Click(object sender, System.EventArgs e)
 		{
-			OnNext();
+			if (!OnNext())
+				return;
 			WizardOption = WizardOption.Next;
 			reallyClose = true;
 			Close();

@@ -1,5 +1,6 @@
 using System;
 using System.Windows.Forms;
+using PelnolorLib.Helpers;
 using Velmetor.Forms;
 
 namespace Velmetor.Wizard
@@ -20,10 +21,14 @@ namespace Velmetor.Wizard
 		{
 			this.api = api;
 			InitializeComponent();
-			for (int i = 1; i <= 9; i++)
-				portComboBox.Items.Add("COM" + i + ":");
-			portComboBox.Text = api.Settings.GPSPort;
-			baudComboBox.Text = api.Settings.BaudRate;
+			// The device's serial ports, as the port settings list them; the saved ones are selected.
+			foreach (ComPortDetails p in PortHelper.ListPorts())
+			{
+				portComboBox.Items.Add(p);
+				if (p.Name == api.Settings.GPSPort)
+					portComboBox.SelectedItem = p;
+			}
+			baudComboBox.SelectedItem = api.Settings.BaudRate;
 		}
 
 		private void InitializeComponent()
@@ -41,6 +46,7 @@ namespace Velmetor.Wizard
 			// 
 			// portComboBox
 			// 
+			this.portComboBox.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList;
 			this.portComboBox.Location = new System.Drawing.Point(16, 80);
 			this.portComboBox.Size = new System.Drawing.Size(208, 22);
 			// 
@@ -58,6 +64,7 @@ namespace Velmetor.Wizard
 			this.baudComboBox.Items.Add("38400");
 			this.baudComboBox.Items.Add("57600");
 			this.baudComboBox.Items.Add("115200");
+			this.baudComboBox.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList;
 			this.baudComboBox.Location = new System.Drawing.Point(16, 130);
 			this.baudComboBox.Size = new System.Drawing.Size(208, 22);
 			// 
@@ -71,10 +78,14 @@ namespace Velmetor.Wizard
 			this.Controls.Add(this.baudComboBox);
 		}
 
-		protected override void OnNext()
+		protected override bool OnNext()
 		{
-			api.Settings.GPSPort = portComboBox.Text;
-			api.Settings.BaudRate = baudComboBox.Text;
+			// With no selection the previous values are kept.
+			if (portComboBox.SelectedItem != null)
+				api.Settings.GPSPort = ((ComPortDetails)portComboBox.SelectedItem).Name;
+			if (baudComboBox.SelectedItem != null)
+				api.Settings.BaudRate = baudComboBox.SelectedItem.ToString();
+			return true;
 		}
 	}
 }
