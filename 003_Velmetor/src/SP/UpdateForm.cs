@@ -80,7 +80,8 @@ namespace Velmetor.SP {
 			this.checkOnStartCheckbox.Size = new System.Drawing.Size(170, 22);
 			this.checkOnStartCheckbox.TabIndex = 0;
 			this.checkOnStartCheckbox.Text = "Check for updates on start";
-			this.checkOnStartCheckbox.CheckStateChanged += new System.EventHandler(this.checkOnStartCheckbox_CheckStateChanged);
+			// CheckedChanged: raised when Checked is set, as OnLoad relies on (Mono raises no CheckStateChanged then).
+			this.checkOnStartCheckbox.CheckedChanged += new System.EventHandler(this.checkOnStartCheckbox_CheckStateChanged);
 
 			// 
 			// UpdateForm
