@@ -60,6 +60,7 @@ namespace PelnolorLib
 			get
 			{
 				return "Velmetor\r\nVersion " + THIS_VERSION + "\r\n\r\n© 2010 Velmetor, Inc.\r\n\r\n"
+					+ "Device: " + Native.GetPlatformType() + (settings.GPSPort == "" ? "" : ", GPS: " + settings.GPSPort) + "\r\n"
 					+ (settings.User == "" ? "No account set up" : "Account: " + settings.User);
 			}
 		}
