@@ -215,7 +215,17 @@ namespace PelnolorLib
 				bluetooth = Native.RegisterBluetoothPort(portName[3] - '0', settings.BluetoothDeviceAddress);
 			}
 			int baud;
-			IntPtr port = Native.OpenPort(portName, int.TryParse(settings.BaudRate, out baud) ? baud : 4800);
+			if (!int.TryParse(settings.BaudRate, out baud))
+				baud = 4800;
+			IntPtr port = Native.OpenPort(portName, baud);
+			IntPtr vport = IntPtr.Zero, output = IntPtr.Zero;
+			if (port != IntPtr.Zero && settings.VirtualPort != "")
+			{
+				// The sentences go on to the output port, for other programs.
+				if (!settings.UsePhysicalOutputPort && settings.LoadVPortAsDevice)
+					vport = Native.RegisterVirtualPort(settings.VirtualPort[3] - '0');
+				output = Native.OpenPort(settings.VirtualPort, baud);
+			}
 			if (port == IntPtr.Zero)
 			{
 				lock (available)
@@ -232,6 +242,8 @@ namespace PelnolorLib
 					int n = Native.ReadPort(port, buffer);
 					if (n < 0)
 						break;
+					if (output != IntPtr.Zero && n > 0)
+						Native.WritePort(output, buffer, n);
 					if (nmea.Add(buffer, n) && nmea.Valid && !stop.WaitOne(0, false))
 						GPSFix(nmea);
 					if (gpsAvailable && !GPSFixed && !stop.WaitOne(0, false))
@@ -244,8 +256,11 @@ namespace PelnolorLib
 				}
 				Native.ClosePort(port);
 			}
-			if (bluetooth != IntPtr.Zero)
-				Native.DeregisterBluetoothPort(bluetooth);
+			if (output != IntPtr.Zero)
+				Native.ClosePort(output);
+			foreach (IntPtr h in new IntPtr[] { vport, bluetooth })
+				if (h != IntPtr.Zero)
+					Native.DeregisterPort(h);
 		}
 
 		/// <summary>The highest COM port the device does not use (for the Bluetooth GPS).</summary>

@@ -1,10 +1,12 @@
 /* STAND-IN for the devices Velmetor positions with: the GPS receiver behind a serial port, the
    Wi-Fi adapter (NDISUIO) and the phone's radio (RIL). Compiled into the coredll stand-in
    (stubs/coredll/coredll.c includes this file), so it answers the Windows CE calls the library
-   makes: CreateFile/ReadFile/CloseHandle/SetCommState on "COMn:", RegisterDevice/DeregisterDevice
-   of a Bluetooth serial port (btd.dll), DeviceIoControl(IOCTL_NDISUIO_QUERY_OID_VALUE,
-   OID_802_11_BSSID_LIST) on "UIO1:", SetDevicePower, and ril.dll's RIL_Initialize,
-   RIL_GetCellTowerInfo, RIL_DevSpecific (neighbour cells) and RIL_Deinitialize.
+   makes: FindFirstDevice/FindNextDevice/FindClose (the serial ports), CreateFile/ReadFile/
+   WriteFile/CloseHandle/SetCommState on "COMn:", RegisterDevice/DeregisterDevice of a Bluetooth
+   serial port (btd.dll) or of another driver's port (a virtual port: opens, stays silent),
+   DeviceIoControl(IOCTL_NDISUIO_QUERY_OID_VALUE, OID_802_11_BSSID_LIST) on "UIO1:",
+   SetDevicePower, and ril.dll's RIL_Initialize, RIL_GetCellTowerInfo, RIL_DevSpecific (neighbour
+   cells) and RIL_Deinitialize.
    What the devices report comes from files in $STUB_DEVICE_DIR (default /tmp/stubs-device), read
    anew on every request or loop, so a tester can change them while the program runs:
      COMn.nmea       the device's serial port COMn: (only ports with a file exist) and what it
@@ -16,7 +18,8 @@
                      without the file the device has no Wi-Fi adapter
      cells.txt       cells in range, lines "mcc mnc lac cid signal" (signal in dBm), the serving cell
                      first; without the file the device has no phone
-   Every request is recorded in $STUB_LOG_DIR/coredll.log. */
+   Every request is recorded in $STUB_LOG_DIR/coredll.log; what is written to port COMn: is
+   appended to $STUB_LOG_DIR/COMn.out. */
 #include <unistd.h>
 #include <dirent.h>
 
@@ -39,7 +42,8 @@ static const char *device_file(const char *name, char *path, size_t n)
 	return path;
 }
 
-/* Bluetooth serial ports registered with RegisterDevice: COM index -> device address. */
+/* Ports registered with RegisterDevice: COM index -> 1 Bluetooth (with the device address) or
+   2 another driver's (virtual) port. */
 static uint64_t bt_address[10];
 static int bt_registered[10];
 
@@ -55,7 +59,7 @@ static struct port ports[MAX_PORTS];
 static FILE *open_nmea(int index)
 {
 	char name[64], path[1024];
-	if (index >= 0 && index < 10 && bt_registered[index])
+	if (index >= 0 && index < 10 && bt_registered[index] == 1)
 		snprintf(name, sizeof name, "%012llX.nmea", (unsigned long long)bt_address[index]);
 	else
 		snprintf(name, sizeof name, "COM%d.nmea", index);
@@ -76,7 +80,7 @@ void *CreateFileW(const void *name, uint32_t access, uint32_t share, void *sec, 
 		for (int i = 0; i < MAX_PORTS; i++)
 			if (!ports[i].open) {
 				FILE *f = open_nmea(index);
-				if (!f)
+				if (!f && !(index < 10 && bt_registered[index] == 2))
 					break;
 				memset(&ports[i], 0, sizeof ports[i]);
 				ports[i].open = 1;
@@ -189,6 +193,24 @@ int FindClose(void *h)
 	return 1;
 }
 
+int WriteFile(void *h, const void *buf, uint32_t n, uint32_t *done, void *ovl)
+{
+	struct port *p = port_of(h);
+	char name[32], path[1024];
+	const char *dir = getenv("STUB_LOG_DIR");
+	*done = 0;
+	if (!p)
+		return 0;
+	snprintf(name, sizeof name, "COM%d.out", p->index);
+	snprintf(path, sizeof path, "%s/%s", dir && *dir ? dir : "/tmp/stubs-log", name);
+	FILE *f = fopen(path, "ab");
+	if (!f)
+		return 0;
+	*done = fwrite(buf, 1, n, f);
+	fclose(f);
+	return 1;
+}
+
 /* DCB: DCBlength, BaudRate, ... */
 int SetCommState(void *h, const uint32_t *dcb)
 {
@@ -206,9 +228,14 @@ void *RegisterDevice(const void *prefix, uint32_t index, const void *lib, const 
 	uint64_t addr;
 	text(prefix, b1, sizeof b1);
 	text(lib, b2, sizeof b2);
-	if (strcmp(b1, "COM") || index > 9 || !info) {
+	if (strcmp(b1, "COM") || index > 9) {
 		record("RegisterDevice %s%u %s = failed", b1, index, b2);
 		return 0;
+	}
+	if (strcmp(b2, "btd.dll") || !info) {
+		bt_registered[index] = 2;
+		record("RegisterDevice COM%u: %s", index, b2);
+		return (void *)(intptr_t)(BT_HANDLE + index);
 	}
 	memcpy(&addr, info + 8, sizeof addr);
 	bt_address[index] = addr;

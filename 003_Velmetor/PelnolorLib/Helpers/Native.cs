@@ -90,7 +90,7 @@ namespace PelnolorLib.Helpers
 		// Wi-Fi adapter through NDISUIO ("UIO1:") and the phone through ril.dll. Under Mono the
 		// device stand-ins in stubs/Devices (inside libcoredll.so) answer these calls.
 
-		private const uint GENERIC_READ = 0x80000000, OPEN_EXISTING = 3;
+		private const uint GENERIC_READ = 0x80000000, GENERIC_WRITE = 0x40000000, OPEN_EXISTING = 3;
 		private const uint IOCTL_NDISUIO_QUERY_OID_VALUE = 0x00120804, OID_802_11_BSSID_LIST = 0x0D010217;
 		private const int WLAN_BSSID_SIZE = 104, CELL_SIZE = 140;
 		private static readonly IntPtr InvalidHandle = new IntPtr(-1);
@@ -99,6 +99,8 @@ namespace PelnolorLib.Helpers
 		private static extern IntPtr CreateFileW(string name, uint access, uint share, IntPtr security, uint disposition, uint flags, IntPtr template);
 		[DllImport("coredll.dll")]
 		private static extern bool ReadFile(IntPtr h, byte[] buffer, uint size, out uint read, IntPtr overlapped);
+		[DllImport("coredll.dll")]
+		private static extern bool WriteFile(IntPtr h, byte[] buffer, uint size, out uint written, IntPtr overlapped);
 		[DllImport("coredll.dll")]
 		private static extern bool CloseHandle(IntPtr h);
 		[DllImport("coredll.dll")]
@@ -125,7 +127,7 @@ namespace PelnolorLib.Helpers
 		/// <summary>Opens a serial port ("COM4:") at the baud rate; IntPtr.Zero when there is none.</summary>
 		public static IntPtr OpenPort(string name, int baud)
 		{
-			IntPtr h = CreateFileW(name, GENERIC_READ, 0, IntPtr.Zero, OPEN_EXISTING, 0, IntPtr.Zero);
+			IntPtr h = CreateFileW(name, GENERIC_READ | GENERIC_WRITE, 0, IntPtr.Zero, OPEN_EXISTING, 0, IntPtr.Zero);
 			if (h == InvalidHandle)
 				return IntPtr.Zero;
 			uint[] dcb = new uint[7];
@@ -143,6 +145,18 @@ namespace PelnolorLib.Helpers
 			return ReadFile(port, buffer, (uint)buffer.Length, out read, IntPtr.Zero) ? (int)read : -1;
 		}
 
+		public static void WritePort(IntPtr port, byte[] buffer, int count)
+		{
+			uint written;
+			WriteFile(port, buffer, (uint)count, out written, IntPtr.Zero);
+		}
+
+		/// <summary>Loads the virtual serial port driver as port COM{index}: (the NMEA output for other programs).</summary>
+		public static IntPtr RegisterVirtualPort(int index)
+		{
+			return RegisterDevice("COM", (uint)index, "VelmetorVPort.dll", null);
+		}
+
 		public static void ClosePort(IntPtr port)
 		{
 			CloseHandle(port);
@@ -157,7 +171,7 @@ namespace PelnolorLib.Helpers
 			return RegisterDevice("COM", (uint)index, "btd.dll", portParams);
 		}
 
-		public static void DeregisterBluetoothPort(IntPtr h)
+		public static void DeregisterPort(IntPtr h)
 		{
 			DeregisterDevice(h);
 		}
