@@ -146,6 +146,9 @@ namespace PelnolorLib
 						available.Add(ActiveType.GPS);
 					if (wifi != IntPtr.Zero)
 						available.Add(ActiveType.WiFi);
+					// Power saving: the adapter is on only while it scans.
+					if (wifi != IntPtr.Zero && settings.WiFiPowerSaving)
+						available.Add(ActiveType.WiFiScanning);
 					if (radio != IntPtr.Zero)
 						available.Add(ActiveType.GSM);
 				}
@@ -245,7 +248,7 @@ namespace PelnolorLib
 					if (output != IntPtr.Zero && n > 0)
 						Native.WritePort(output, buffer, n);
 					if (nmea.Add(buffer, n) && nmea.Valid && !stop.WaitOne(0, false))
-						GPSFix(nmea);
+						GPSFix(nmea, stop);
 					if (gpsAvailable && !GPSFixed && !stop.WaitOne(0, false))
 					{
 						gpsAvailable = false;
@@ -276,7 +279,7 @@ namespace PelnolorLib
 		}
 
 		/// <summary>A GPS fix: the heading is the course when moving, else the bearing from the last fix.</summary>
-		private void GPSFix(NmeaReader nmea)
+		private void GPSFix(NmeaReader nmea, ManualResetEvent stop)
 		{
 			Location fix = new Location(nmea.Longitude, nmea.Latitude, nmea.Hdop > 0 ? nmea.Hdop * 5 : 10);
 			double newHeading = heading;
@@ -293,7 +296,8 @@ namespace PelnolorLib
 				if (GPSStatusChanged != null)
 					GPSStatusChanged(true);
 			}
-			NewLocation(fix, newHeading, "GPS");
+			if (!stop.WaitOne(0, false))
+				NewLocation(fix, newHeading, "GPS");
 		}
 
 		private static double Bearing(Location from, Location to)
@@ -321,7 +325,12 @@ namespace PelnolorLib
 			if (sources.Contains(ActiveType.WiFi))
 			{
 				currentActive = ActiveType.WiFi;
+				bool powerSaving = sources.Contains(ActiveType.WiFiScanning);
+				if (powerSaving)
+					Native.SetWiFiPower(true);
 				Hashtable aps = Native.ScanAccessPoints(wifi);
+				if (powerSaving)
+					Native.SetWiFiPower(false);
 				if (aps != null)
 					accessPointsFromScan = aps;
 				if (stop.WaitOne(ScanTime, false))
