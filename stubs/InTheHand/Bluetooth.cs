@@ -74,7 +74,9 @@ namespace InTheHand.Net.Bluetooth
 		{
 			get
 			{
-				string dir = Environment.GetEnvironmentVariable("STUB_DEVICE_DIR") ?? "/tmp/stubs-device";
+				string dir = Environment.GetEnvironmentVariable("STUB_DEVICE_DIR");
+				if (string.IsNullOrEmpty(dir))
+					dir = "/tmp/stubs-device";
 				return Path.Combine(dir, "bluetooth.txt");
 			}
 		}
@@ -109,7 +111,9 @@ namespace InTheHand.Net.Bluetooth
 			set
 			{
 				mode = value;
-				string dir = Environment.GetEnvironmentVariable("STUB_LOG_DIR") ?? "/tmp/stubs-log";
+				string dir = Environment.GetEnvironmentVariable("STUB_LOG_DIR");
+				if (string.IsNullOrEmpty(dir))
+					dir = "/tmp/stubs-log";
 				Directory.CreateDirectory(dir);
 				File.AppendAllText(Path.Combine(dir, "bluetooth.log"), "mode " + value + "\n");
 			}

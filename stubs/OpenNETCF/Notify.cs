@@ -10,7 +10,9 @@ namespace OpenNETCF.Win32.Notify
 	{
 		public static void RunAppAtTime(string appName, DateTime time)
 		{
-			string dir = Environment.GetEnvironmentVariable("STUB_LOG_DIR") ?? "/tmp/stubs-log";
+			string dir = Environment.GetEnvironmentVariable("STUB_LOG_DIR");
+			if (string.IsNullOrEmpty(dir))
+				dir = "/tmp/stubs-log";
 			Directory.CreateDirectory(dir);
 			string when = time == DateTime.MinValue ? "cancel" : time.ToString("yyyy-MM-dd HH:mm:ss");
 			File.AppendAllText(Path.Combine(dir, "notify.log"), when + "\t" + appName + "\n");

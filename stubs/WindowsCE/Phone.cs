@@ -9,7 +9,9 @@ namespace Microsoft.WindowsMobile.Telephony
 	{
 		public void Talk(string number)
 		{
-			string dir = Environment.GetEnvironmentVariable("STUB_LOG_DIR") ?? "/tmp/stubs-log";
+			string dir = Environment.GetEnvironmentVariable("STUB_LOG_DIR");
+			if (string.IsNullOrEmpty(dir))
+				dir = "/tmp/stubs-log";
 			Directory.CreateDirectory(dir);
 			File.AppendAllText(Path.Combine(dir, "phone.log"), number + "\n");
 		}
