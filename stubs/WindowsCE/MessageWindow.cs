@@ -21,7 +21,9 @@ namespace Microsoft.WindowsCE.Forms
 		public MessageWindow()
 		{
 			window = new Window(this);
-			window.CreateHandle(new CreateParams());
+			CreateParams cp = new CreateParams();
+			cp.Caption = "";
+			window.CreateHandle(cp);
 		}
 
 		public IntPtr Hwnd
