@@ -1,5 +1,6 @@
 // STAND-IN for OpenNETCF.Diagnostics.Process/ProcessStartInfo (ShellExecuteEx on Windows CE): hands
-// on to System.Diagnostics.Process.
+// on to System.Diagnostics.Process. As the Windows CE shell does, a URL opens in the device's
+// browser, iexplore (found on PATH: the browser stand-in stubs/bin/iexplore).
 using System;
 
 namespace OpenNETCF.Diagnostics
@@ -28,6 +29,11 @@ namespace OpenNETCF.Diagnostics
 		{
 			System.Diagnostics.ProcessStartInfo psi = new System.Diagnostics.ProcessStartInfo(StartInfo.FileName);
 			psi.UseShellExecute = StartInfo.UseShellExecute;
+			if (StartInfo.UseShellExecute && StartInfo.FileName.Contains("://"))
+			{
+				psi = new System.Diagnostics.ProcessStartInfo("iexplore", "\"" + StartInfo.FileName + "\"");
+				psi.UseShellExecute = false;
+			}
 			System.Diagnostics.Process.Start(psi);
 			return true;
 		}
