@@ -218,7 +218,7 @@ namespace PelnolorLib
 			catch (WebException e)
 			{
 				if (e.Response == null)
-					throw new VelmetorAPIException("Unable to contact the Velmetor server (" + e.Message + ")", e);
+					throw new VelmetorAPIException("Unable to contact the Velmetor server", e);
 				using (StreamReader reader = new StreamReader(e.Response.GetResponseStream(), Encoding.UTF8))
 					throw new VelmetorAPIException(reader.ReadToEnd(), e);
 			}
