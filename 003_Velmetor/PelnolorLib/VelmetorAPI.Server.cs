@@ -236,25 +236,29 @@ namespace PelnolorLib
 
 		/// <summary>
 		/// Called at each new location: with Appear Visible on, the position goes to the server;
-		/// turned off, the server is told once to hide the user. Nothing while offline.
+		/// turned off, the server is told once to hide the user. With the SMS Tracker on, the server
+		/// texts the position to its number. Nothing while offline.
 		/// </summary>
 		partial void OnNewLocation(Location loc)
 		{
-			if (settings.WorkOffline || settings.User == "" || (!settings.LocationTrackingEnabled && !visibleOnServer))
+			if (settings.WorkOffline || settings.User == "")
 				return;
+			string[] fix = { "lat", F(loc.Latitude), "lon", F(loc.Longitude), "radius", F(loc.Radius),
+				"time", loc.TimeTicks.ToString(CultureInfo.InvariantCulture), "to", settings.SmsTrackerNumber };
 			try
 			{
-				if (!settings.LocationTrackingEnabled)
+				if (settings.LocationTrackingEnabled && loc.IsValid)
+				{
+					Post("position", null, false, fix);
+					visibleOnServer = true;
+				}
+				else if (!settings.LocationTrackingEnabled && visibleOnServer)
 				{
 					Post("hide", null, false);
 					visibleOnServer = false;
 				}
-				else if (loc.IsValid)
-				{
-					Post("position", null, false, "lat", F(loc.Latitude), "lon", F(loc.Longitude),
-						"radius", F(loc.Radius), "time", loc.TimeTicks.ToString(CultureInfo.InvariantCulture));
-					visibleOnServer = true;
-				}
+				if (settings.SmsTrackerEnabled && settings.SmsTrackerNumber != "" && loc.IsValid)
+					Post("sms", null, false, fix);
 			}
 			catch (Exception e)
 			{

@@ -34,6 +34,8 @@ namespace PelnolorLib
 			"ManageWiFiPowerForStartStop", false,
 			"WorkOffline", false,
 			"ServerUrl", "http://www.velmetor.example/service/",
+			"SmsTrackerEnabled", false,
+			"SmsTrackerNumber", "",
 		};
 
 		private readonly Hashtable values = new Hashtable();
@@ -114,5 +116,8 @@ namespace PelnolorLib
 		public bool WorkOffline { get { return B("WorkOffline"); } set { values["WorkOffline"] = value; } }
 		/// <summary>Base address of Velmetor's server.</summary>
 		public string ServerUrl { get { return S("ServerUrl"); } set { values["ServerUrl"] = value; } }
+		/// <summary>SMS Tracker: each new location is texted to SmsTrackerNumber (through the server).</summary>
+		public bool SmsTrackerEnabled { get { return B("SmsTrackerEnabled"); } set { values["SmsTrackerEnabled"] = value; } }
+		public string SmsTrackerNumber { get { return S("SmsTrackerNumber"); } set { values["SmsTrackerNumber"] = value; } }
 	}
 }

@@ -167,6 +167,22 @@ namespace Velmetor.Tests
 		}
 
 		[Test]
+		public void SmsTrackerTextsEachNewLocationToItsNumberWhileEnabled()
+		{
+			VelmetorAPI api = Api("texter");
+			SP.SmsTrackerForm form = new SP.SmsTrackerForm(api);
+			((CheckBox)form.Controls[0]).Checked = true;
+			form.Controls[2].Text = "07700 900123";
+			form.Menu.MenuItems[0].PerformClick();
+			Fix(api, 55.8612, -4.2502);
+			api.Settings.SmsTrackerEnabled = false;
+			Fix(api, 55.9, -4.3);
+			string[] texts = File.ReadAllLines(Path.Combine(ServerFixture.LogDir, "sms.log")).Where(l => l.Contains("texter")).ToArray();
+			Assert.AreEqual(1, texts.Length);
+			StringAssert.StartsWith("07700 900123\ttexter is at 55.8612,-4.2502", texts[0]);
+		}
+
+		[Test]
 		public void BuddiesInsideTheRectangleComeBackAndThoseOutsideDoNot()
 		{
 			foreach (object[] b in new[] { new object[] { "near", 55.0 }, new object[] { "far", 57.0 } })

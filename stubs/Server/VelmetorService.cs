@@ -3,7 +3,8 @@
 // and visibility (positions.txt: user, visible, lat, lon, radius, time ticks), the access-point location
 // database (aplocations.txt: AP|CELL, id, lat, lon, radius) and the debug reports (debug/*.txt). Each call
 // is a POST to http://www.velmetor.example/service/NAME with its fields in the query string and any lines
-// in the body; every call is also written to $STUB_LOG_DIR/velmetor.log (default /tmp/stubs-log).
+// in the body; every call is also written to $STUB_LOG_DIR/velmetor.log (default /tmp/stubs-log). The SMS
+// Tracker's texts, which the real server would send to the phone network, go to $STUB_LOG_DIR/sms.log.
 using System;
 using System.Collections.Generic;
 using System.Globalization;
@@ -77,6 +78,10 @@ namespace Stubs.Server
                             positions[user][1] = "0";
                         Save("positions.txt", positions);
                         return Ok(c, "Hidden");
+                    case "sms":
+                        File.AppendAllText(Path.Combine(logDir, "sms.log"), q["to"] + "\t" + user + " is at " + q["lat"] + "," + q["lon"]
+                            + " (within " + Math.Round(Num(q["radius"])) + " m) at " + new DateTime(long.Parse(q["time"])).ToString("HH:mm") + Environment.NewLine);
+                        return Ok(c, "Text sent to " + q["to"]);
                     case "buddies":
                         double top = Num(q["top"]), left = Num(q["left"]), bottom = Num(q["bottom"]), right = Num(q["right"]);
                         var inside = positions.Values.Where(p => p[0] != user && p[1] == "1" && accounts.ContainsKey(p[0])

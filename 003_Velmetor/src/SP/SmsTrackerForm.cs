@@ -1,14 +1,13 @@
 using System;
 using System.Drawing;
 using System.Windows.Forms;
-using OpenNETCF.Win32;
 using PelnolorLib;
 using PelnolorLib.Helpers;
 
 namespace Velmetor.SP {
 	/// <summary>
 	/// The SMS tracker: whether the phone's location is also sent by SMS, and to which number. Done
-	/// keeps both under HKLM\Software\Velmetor.
+	/// keeps both in the API settings.
 	/// </summary>
 	public class SmsTrackerForm : System.Windows.Forms.Form {
 		private System.Windows.Forms.MainMenu mainMenu1;
@@ -22,10 +21,8 @@ namespace Velmetor.SP {
 		public SmsTrackerForm(PelnolorLib.VelmetorAPI api) {
 			InitializeComponent();
 			this.api = api;
-			RegistryKey key = Registry.LocalMachine.CreateSubKey(@"Software\Velmetor");
-			enabledCheckBox.Checked = (int)key.GetValue("SmsTrackerEnabled", 0) == 1;
-			numberTextBox.Text = (string)key.GetValue("SmsTrackerNumber", "");
-			key.Close();
+			enabledCheckBox.Checked = api.Settings.SmsTrackerEnabled;
+			numberTextBox.Text = api.Settings.SmsTrackerNumber;
 
 			Tools.SetFontsSP(this);
 			// If the current form is being loaded on a VGA device then rescale 
@@ -103,10 +100,9 @@ namespace Velmetor.SP {
 		#endregion
 
 		private void doneMenuItem_Click(object sender, System.EventArgs e) {
-			RegistryKey key = Registry.LocalMachine.CreateSubKey(@"Software\Velmetor");
-			key.SetValue("SmsTrackerEnabled", enabledCheckBox.Checked ? 1 : 0);
-			key.SetValue("SmsTrackerNumber", numberTextBox.Text);
-			key.Close();
+			api.Settings.SmsTrackerEnabled = enabledCheckBox.Checked;
+			api.Settings.SmsTrackerNumber = numberTextBox.Text;
+			api.Settings.Save();
 			DialogResult = DialogResult.OK;
 		}
 
