@@ -81,12 +81,7 @@ namespace PelnolorLib
 		public bool IsSyncNeeded()
 		{
 			string located = BPlusWiFiDatabase.GetLocatedFileName();
-			return HasData(located) || HasData(located + ".sync");
-		}
-
-		private static bool HasData(string file)
-		{
-			return File.Exists(file) && new FileInfo(file).Length > 0;
+			return File.Exists(located) && new FileInfo(located).Length > 0;
 		}
 
 		/// <summary>
@@ -138,26 +133,24 @@ namespace PelnolorLib
 		}
 
 		/// <summary>
-		/// The exchange with the server: uploads what was located since the last sync (kept aside
-		/// in a .sync file until the server has it), then replaces the access-point file with the
-		/// server's locations. Returns true when complete, false when cancelled.
+		/// The exchange with the server: uploads what was located since the last sync, which then
+		/// leaves the located file (positioning may have appended more meanwhile), and replaces the
+		/// access-point file with the server's locations. Returns true when complete, false when
+		/// cancelled.
 		/// </summary>
 		private bool DoSync(string accessPointFile)
 		{
 			string located = BPlusWiFiDatabase.GetLocatedFileName();
-			string pending = located + ".sync";
+			string upload;
 			lock (typeof(BPlusWiFiDatabase))
-				if (File.Exists(located))
-				{
-					File.AppendAllText(pending, File.ReadAllText(located));
-					File.Delete(located);
-				}
-			string upload = File.Exists(pending) ? File.ReadAllText(pending) : "";
+				upload = File.Exists(located) ? File.ReadAllText(located) : "";
 			if (syncCancelled)
 				return false;
 			SyncStatus(10, "Uploading " + Lines(upload) + " located");
 			Post("aps/upload", upload, true);
-			File.Delete(pending);
+			lock (typeof(BPlusWiFiDatabase))
+				if (File.Exists(located))
+					File.WriteAllText(located, File.ReadAllText(located).Substring(upload.Length));
 			if (syncCancelled)
 				return false;
 			SyncStatus(50, "Downloading locations");

@@ -31,7 +31,6 @@ namespace Velmetor.Tests
 				a.Settings.BuddyCheckingEnabled = false;
 			before.Save();
 			File.Delete(located);
-			File.Delete(located + ".sync");
 		}
 
 		VelmetorAPI Api(string user)
