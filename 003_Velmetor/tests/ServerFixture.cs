@@ -1,7 +1,13 @@
 using System;
 using System.IO;
 using NUnit.Framework;
+using NUnit.Framework.Interfaces;
 using Stubs.Server;
+
+// Every test on one STA thread: Mono's WindowsFormsSynchronizationContext posts through a control
+// of the thread that made the first control, so all forms must live on the same thread.
+[assembly: Apartment(System.Threading.ApartmentState.STA)]
+[assembly: Velmetor.Tests.NoDevices]
 
 namespace Velmetor.Tests
 {
@@ -49,6 +55,30 @@ namespace Velmetor.Tests
 			Directory.CreateDirectory(dir);
 			Environment.SetEnvironmentVariable(variable, dir);
 			return dir;
+		}
+	}
+
+	/// <summary>
+	/// Each test starts with no device files in STUB_DEVICE_DIR: the devices one test set up are
+	/// not seen by the next.
+	/// </summary>
+	[AttributeUsage(AttributeTargets.Assembly)]
+	public class NoDevicesAttribute : Attribute, ITestAction
+	{
+		public ActionTargets Targets
+		{
+			get { return ActionTargets.Test; }
+		}
+
+		public void BeforeTest(ITest test)
+		{
+			if (ServerFixture.DeviceDir != null)
+				foreach (string f in Directory.GetFiles(ServerFixture.DeviceDir))
+					File.Delete(f);
+		}
+
+		public void AfterTest(ITest test)
+		{
 		}
 	}
 }

@@ -41,6 +41,7 @@ namespace Velmetor.Tests
 		public void FirstStartShowsAccountSetupDashAndMapThenExitCloses()
 		{
 			Microsoft.Win32.Registry.LocalMachine.DeleteSubKeyTree(@"Software\Velmetor", false);
+			Microsoft.Win32.Registry.SetValue(@"HKEY_LOCAL_MACHINE\Software\Velmetor", "RunWizard", 0);	// past the setup wizard (WizardTests)
 			bool sawAccountSetup = false, sawMap = false;
 			int leds = 0;
 			Exception error = null;
@@ -78,11 +79,13 @@ namespace Velmetor.Tests
 					Application.ExitThread();
 				}
 			};
-			Application.ThreadException += (s, e) => { error = e.Exception; };
+			System.Threading.ThreadExceptionEventHandler failed = (s, e) => { error = e.Exception; };
+			Application.ThreadException += failed;
 			timer.Start();
 
 			typeof(DashForm).GetMethod("Main", BindingFlags.NonPublic | BindingFlags.Static).Invoke(null, new object[] { new string[0] });
 
+			Application.ThreadException -= failed;
 			timer.Dispose();
 			Assert.IsNull(error, "" + error);
 			Assert.IsTrue(sawAccountSetup, "account setup on a first start");
