@@ -8,7 +8,7 @@ fi
 export MONO_IOMAP=all
 # Programs reach the stand-in server (stubs/Server) through the standard proxy setting; the tests
 # start it in-process on this port.
-export http_proxy=http://127.0.0.1:8089/ no_proxy=
+export http_proxy=http://127.0.0.1:8089/ no_proxy= PATH="$PWD/stubs/bin:$PATH"
 if ! dotnet build Suite.proj -nologo -v q -clp:ErrorsOnly; then
   echo "build failed"
   echo "0 passed, 1 failed"
