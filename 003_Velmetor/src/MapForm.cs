@@ -1812,7 +1812,8 @@ String.Format("{0:0,0}", ui.Radius) + "M";
             }
 
             this.bluetoothGPSMenuItem.Enabled = false;
-            this.menuItem1.MenuItems.Remove(this.bluetoothGPSMenuItem);
+            if (this.bluetoothGPSMenuItem.Parent == this.menuItem1)  // .NET ignores removing a non-child; Mono throws
+                this.menuItem1.MenuItems.Remove(this.bluetoothGPSMenuItem);
         }
 
         private void lockOnButton_Click(object sender, EventArgs e)
