@@ -836,20 +836,19 @@ namespace WMRom_Customizer
 			RegistryKey sk7 = rk6.OpenSubKey("ControlPanel\\Sounds\\StandardInCallVolume",true);
 			RegistryKey sk8 = rk6.OpenSubKey("ControlPanel\\Sounds\\QuietestInCallVolume",true);
 
-			// Registry value names are matched without regard to case, so "script" here is the
-			// value readPhoneTAB reads as "Script". All three volume levels get the same string,
+			// "Script" is the value readPhoneTAB reads. All three volume levels get the same string,
 			// but the reader looks only at the loudest one.
 			if (checkBox10.Checked == false)
 			{
-				sk6.SetValue("script", "p", RegistryValueKind.String);
-				sk7.SetValue("script", "p", RegistryValueKind.String);
-				sk8.SetValue("script", "p", RegistryValueKind.String);
+				sk6.SetValue("Script", "p", RegistryValueKind.String);
+				sk7.SetValue("Script", "p", RegistryValueKind.String);
+				sk8.SetValue("Script", "p", RegistryValueKind.String);
 			}
 			else
 			{
-				sk6.SetValue("script", "", RegistryValueKind.String);
-				sk7.SetValue("script", "", RegistryValueKind.String);
-				sk8.SetValue("script", "", RegistryValueKind.String);
+				sk6.SetValue("Script", "", RegistryValueKind.String);
+				sk7.SetValue("Script", "", RegistryValueKind.String);
+				sk8.SetValue("Script", "", RegistryValueKind.String);
 			}
 			RegistryKey rk9 = Registry.LocalMachine;
 			RegistryKey sk9 = rk9.OpenSubKey("Drivers\\BuiltIn\\RIL",true);

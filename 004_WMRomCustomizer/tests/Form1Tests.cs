@@ -160,7 +160,7 @@ namespace WMRom_Customizer.Tests
 				LM + "Software\\Microsoft\\Internet Explorer\\Navigation", "4-Way Nav", 1,
 				CU + "Software\\Microsoft\\Windows\\CurrentVersion\\Explorer\\Shell Folders", "Cookies", "\\Storage Card\\Pocket IE\\Cookies",
 				LM + "Software\\OEM\\Qwerty", "Layout", 132103, LM + "SOFTWARE\\OEM\\PhoneSetting", "ShowNITZPage", 1,
-				LM + "Security\\Phone\\Skin", "Enabled", 1, CU + "ControlPanel\\Sounds\\QuietestInCallVolume", "script", "",
+				LM + "Security\\Phone\\Skin", "Enabled", 1, CU + "ControlPanel\\Sounds\\LoudestInCallVolume", "Script", "",
 				LM + "Drivers\\BuiltIn\\RIL", "EnableDTMFSupport", 1, LM + "ControlPanel\\Phone", "Flags2", 16,
 				LM + "Software\\Microsoft\\Inbox\\Settings", "SMSNoSentMsg", 1, CU + "Software\\Microsoft\\Bluetooth\\Settings", "LocalName", "MyPhone",
 				LM + "Software\\Microsoft\\Obex", "IsEnabled", 0, LM + "Software\\Microsoft\\Bluetooth\\A2DP\\Settings", "UseJointStereo", 0,
