@@ -29,5 +29,8 @@ esac
 if [ -n "${DISPLAY:-}" ]; then
   mono "$exe" "$@"
 else
-  xvfb-run -a -s "-screen 0 1024x768x24" mono "$exe" "$@"
+  # A device-sized screen whose window manager shows one full-screen window at a time, as the
+  # device does (forms are brought to the front and activated).
+  xvfb-run -a -s "-screen 0 480x640x24" sh -c \
+    'command -v matchbox-window-manager >/dev/null && matchbox-window-manager -use_titlebar no & exec mono "$@"' sh "$exe" "$@"
 fi
