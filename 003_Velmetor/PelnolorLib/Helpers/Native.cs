@@ -1,6 +1,5 @@
 using System;
 using System.Runtime.InteropServices;
-using System.Text;
 using System.Threading;
 using System.Windows.Forms;
 
@@ -33,11 +32,13 @@ namespace PelnolorLib.Helpers
 		[DllImport("coredll.dll", CharSet = CharSet.Unicode)]
 		private static extern int SystemParametersInfo(uint uiAction, uint uiParam, byte[] pvParam, uint fWinIni);
 
-		[DllImport("coredll.dll", EntryPoint = "RegisterWindowMessage", CharSet = CharSet.Unicode)]
-		private static extern int RegisterWindowMessageW(string name);
+		/// <summary>The system-wide id of a named window message: the same name gives the same id in every process.</summary>
+		[DllImport("coredll.dll", CharSet = CharSet.Unicode)]
+		public static extern int RegisterWindowMessage(string name);
 
-		[DllImport("coredll.dll", EntryPoint = "CeGetCurrentTrust")]
-		private static extern int CeGetCurrentTrustNative();
+		/// <summary>The trust level the program runs with (2 = fully trusted).</summary>
+		[DllImport("coredll.dll")]
+		public static extern int CeGetCurrentTrust();
 
 		[DllImport("coredll.dll")]
 		private static extern void SystemIdleTimerReset();
@@ -48,24 +49,7 @@ namespace PelnolorLib.Helpers
 			byte[] buf = new byte[256];
 			if (SystemParametersInfo(SPI_GETPLATFORMTYPE, (uint)buf.Length, buf, 0) == 0)
 				return "";
-			// The text may come back as 8-, 16- or 32-bit characters.
-			int width = buf[1] != 0 ? 1 : (buf[2] != 0 || buf[3] != 0 ? 2 : 4);
-			StringBuilder sb = new StringBuilder();
-			for (int i = 0; i + width <= buf.Length && buf[i] != 0; i += width)
-				sb.Append((char)buf[i]);
-			return sb.ToString();
-		}
-
-		/// <summary>The system-wide id of a named window message: the same name gives the same id in every process.</summary>
-		public static int RegisterWindowMessage(string name)
-		{
-			return RegisterWindowMessageW(name);
-		}
-
-		/// <summary>The trust level the program runs with (2 = fully trusted).</summary>
-		public static int CeGetCurrentTrust()
-		{
-			return CeGetCurrentTrustNative();
+			return PortHelper.Text(buf, 0, buf.Length / 2);
 		}
 
 		/// <summary>

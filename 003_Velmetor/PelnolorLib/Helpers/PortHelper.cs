@@ -44,7 +44,8 @@ namespace PelnolorLib.Helpers
 			return new ArrayList(found.Values);
 		}
 
-		private static string Text(byte[] b, int at, int length)
+		/// <summary>The text of a zero-terminated UTF-16 buffer of length characters at the offset.</summary>
+		internal static string Text(byte[] b, int at, int length)
 		{
 			string s = Encoding.Unicode.GetString(b, at, length * 2);
 			return s.IndexOf('\0') < 0 ? s : s.Substring(0, s.IndexOf('\0'));
