@@ -8,20 +8,19 @@ namespace PelnolorLib
 {
 	/// <summary>
 	/// Uploads a location debug report (a scan and the true position) in the background. Each
-	/// Start ends in exactly one of Completed, Failed or Cancelled, raised on the UI thread.
-	/// Reusable: SetDebugInfo and Start again for the next report.
+	/// Start ends in exactly one of Completed or Failed, raised on the UI thread (nothing cancels a
+	/// report). Reusable: SetDebugInfo and Start again for the next report.
 	/// </summary>
 	public class DebugReporter
 	{
 		public event EventHandler Completed;
-		public event EventHandler Cancelled;
+		/// <summary>Never raised: nothing cancels a report.</summary>
+		public event EventHandler Cancelled { add { } remove { } }
 		public event ThreadExceptionEventHandler Failed;
 
 		private readonly VelmetorAPI api;
 		private Hashtable scan;
 		private Location trueLocation;
-		private volatile bool cancelRequested;
-		private Thread thread;
 
 		public DebugReporter(VelmetorAPI api)
 		{
@@ -37,27 +36,17 @@ namespace PelnolorLib
 
 		public void Start()
 		{
-			cancelRequested = false;
-			thread = new Thread(new ThreadStart(Run));
+			Thread thread = new Thread(new ThreadStart(Run));
 			thread.IsBackground = true;
 			thread.Start();
-		}
-
-		public void Cancel()
-		{
-			cancelRequested = true;
 		}
 
 		private void Run()
 		{
 			try
 			{
-				if (!cancelRequested)
-					Upload(scan, trueLocation);
-				if (cancelRequested)
-					api.OnUIThread(Cancelled, false, this, EventArgs.Empty);
-				else
-					api.OnUIThread(Completed, false, this, EventArgs.Empty);
+				Upload(scan, trueLocation);
+				api.OnUIThread(Completed, false, this, EventArgs.Empty);
 			}
 			catch (Exception e)
 			{
