@@ -41,10 +41,5 @@ namespace PelnolorLib
 					&& radius >= 0;
 			}
 		}
-
-		public override string ToString()
-		{
-			return string.Format(System.Globalization.CultureInfo.InvariantCulture, "{0:F6},{1:F6} ±{2:F0}m", latitude, longitude, radius);
-		}
 	}
 }

@@ -12,10 +12,6 @@ namespace PelnolorLib
 			version = new Version(major, minor, build);
 		}
 
-		public int Major { get { return version.Major; } }
-		public int Minor { get { return version.Minor; } }
-		public int Build { get { return version.Build; } }
-
 		public override string ToString()
 		{
 			return version.ToString(3);

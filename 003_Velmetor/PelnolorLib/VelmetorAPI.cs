@@ -18,12 +18,10 @@ namespace PelnolorLib
 		private static Platform platform;
 
 		private readonly VelmetorAPISettings settings;
-		private readonly Mode mode;
 
 		public VelmetorAPI(VelmetorAPISettings settings, Mode mode)
 		{
 			this.settings = settings;
-			this.mode = mode;
 			debugReporter = new DebugReporter(this);
 			OnCreated();
 		}

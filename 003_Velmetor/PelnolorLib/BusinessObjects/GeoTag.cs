@@ -1,10 +1,9 @@
 namespace PelnolorLib.BusinessObjects
 {
-	/// <summary>A tagged place: its id, description and location.</summary>
+	/// <summary>A tagged place: its id and description.</summary>
 	public class GeoTag
 	{
 		public int Id;
 		public string Description;
-		public Location Location;
 	}
 }

@@ -13,7 +13,6 @@ namespace PelnolorLib.Helpers
 		}
 
 		public string Name { get { return name; } }
-		public string Description { get { return description; } }
 
 		public override string ToString()
 		{

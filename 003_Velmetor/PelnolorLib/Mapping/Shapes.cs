@@ -57,16 +57,11 @@ namespace PelnolorLib.Mapping
 		}
 	}
 
-	/// <summary>A named place pinned to the map.</summary>
+	/// <summary>A named place pinned to the map (the map keeps it; nothing reads or draws it).</summary>
 	public class PushPin
 	{
-		public readonly string Title, Description, Url;
-		public readonly GeoPoint GeoPoint;
-
 		public PushPin(string title, string description, string url, double latitude, double longitude)
 		{
-			Title = title; Description = description; Url = url;
-			GeoPoint = new GeoPoint(longitude, latitude);
 		}
 	}
 

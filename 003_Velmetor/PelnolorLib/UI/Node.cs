@@ -6,13 +6,11 @@ namespace PelnolorLib.UI
 	public class Node
 	{
 		public string Text;
-		public Node parent;
 		public ArrayList children = new ArrayList();
 
 		public Node(string text, Node parent)
 		{
 			Text = text;
-			this.parent = parent;
 			if (parent != null)
 				parent.children.Add(this);
 		}
