@@ -65,9 +65,8 @@ namespace PelnolorLib
 				foreach (DictionaryEntry e in scan)
 					lines.Append(string.Format(CultureInfo.InvariantCulture, "{0}\t{1}\n", e.Key, e.Value));
 			api.Post("debug", lines.ToString(), false,
-				"lat", trueLocation.Latitude.ToString("R", CultureInfo.InvariantCulture),
-				"lon", trueLocation.Longitude.ToString("R", CultureInfo.InvariantCulture),
-				"radius", trueLocation.Radius.ToString("R", CultureInfo.InvariantCulture));
+				"lat", VelmetorAPI.F(trueLocation.Latitude), "lon", VelmetorAPI.F(trueLocation.Longitude),
+				"radius", VelmetorAPI.F(trueLocation.Radius));
 		}
 	}
 }

@@ -222,7 +222,7 @@ namespace PelnolorLib
 			}
 		}
 
-		private static string F(double d)
+		internal static string F(double d)
 		{
 			return d.ToString("R", CultureInfo.InvariantCulture);
 		}
