@@ -51,8 +51,6 @@ namespace Velmetor.Tests
 		[SetUp]
 		public void Device()
 		{
-			foreach (string f in Directory.GetFiles(ServerFixture.DeviceDir))
-				File.Delete(f);
 			File.WriteAllText(Device("COM4.nmea"), Nmea());
 			File.WriteAllText(Device("COM1.nmea"), "");
 			File.Delete(BPlusWiFiDatabase.GetLocatedFileName());

@@ -58,8 +58,8 @@ namespace Velmetor.Tests
 		/// <summary>A new fix as the positioning code records it.</summary>
 		static void Fix(VelmetorAPI api, double lat, double lon)
 		{
-			MethodInfo m = typeof(VelmetorAPI).GetMethod("NewLocation", BindingFlags.NonPublic | BindingFlags.Instance);
-			m.Invoke(api, new object[] { new Location(lon, lat, 20), 0.0, "GPS" }.Take(m.GetParameters().Length).ToArray());
+			typeof(VelmetorAPI).GetMethod("NewLocation", BindingFlags.NonPublic | BindingFlags.Instance)
+				.Invoke(api, new object[] { new Location(lon, lat, 20), 0.0, "GPS" });
 		}
 
 		/// <summary>Runs a sync to the end and returns the events: started, the progress values, then finished(success).</summary>
