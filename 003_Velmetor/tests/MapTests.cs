@@ -22,19 +22,11 @@ namespace Velmetor.Tests
 		const BindingFlags Any = BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Instance;
 		VelmetorAPI api;
 
-		static object Field(object o, string name) { return o.GetType().GetField(name, Any).GetValue(o); }
 		static object Call(object o, string name, params object[] args) { return o.GetType().GetMethod(name, Any).Invoke(o, args); }
 		static string[] Tiles()
 		{
 			string log = Path.Combine(ServerFixture.LogDir, "tiles.log");
 			return File.Exists(log) ? File.ReadAllLines(log) : new string[0];
-		}
-
-		static void Until(Func<bool> done)
-		{
-			DateTime end = DateTime.Now.AddSeconds(5);
-			while (!done() && DateTime.Now < end) { Application.DoEvents(); Thread.Sleep(20); }
-			Assert.IsTrue(done(), "timed out");
 		}
 
 		/// <summary>Paints the map as a repaint would and tells whether tiles cover it (corners and centre).</summary>
@@ -85,7 +77,7 @@ namespace Velmetor.Tests
 			Settings.MapStyle = 0;
 			int before = Tiles().Length;
 			MapForm form = NewMapForm("cache1", 14);
-			Until(() => Covered(form.Map));
+			Ui.Until(() => Covered(form.Map));
 			string[] fetched = Tiles().Skip(before).ToArray();
 			Assert.IsTrue(fetched.Length > 0 && fetched.All(t => t.StartsWith("r 14 ")));
 			Assert.AreEqual(fetched.Length, fetched.Distinct().Count(), "a tile fetched twice");
@@ -99,15 +91,15 @@ namespace Velmetor.Tests
 		public void ZoomAndDragChangeTheViewportMapMovedReportsAndClosingKeepsIt()
 		{
 			MapForm form = NewMapForm("cache2", 14);
-			double[] rect = (double[])Field(api, "requestRect");
+			double[] rect = (double[])Ui.Field(api, "requestRect");
 			double width = rect[3] - rect[1];
 			Assert.That(Lon, Is.InRange(rect[1], rect[3]));
 
-			((MenuItem)Field(form, "zoomOutMenuItem")).PerformClick();
+			((MenuItem)Ui.Field(form, "zoomOutMenuItem")).PerformClick();
 			Assert.AreEqual(13, form.Map.ZoomLevel);
 			Assert.AreEqual(2 * width, rect[3] - rect[1], 1e-9);
-			Call(Field(form, "zoomInButton"), "OnClick", EventArgs.Empty);
-			Call(Field(form, "zoomInButton"), "OnClick", EventArgs.Empty);
+			Call(Ui.Field(form, "zoomInButton"), "OnClick", EventArgs.Empty);
+			Call(Ui.Field(form, "zoomInButton"), "OnClick", EventArgs.Empty);
 			Assert.AreEqual(width / 2, rect[3] - rect[1], 1e-9);
 
 			double left = rect[1], top = rect[0];
@@ -126,13 +118,13 @@ namespace Velmetor.Tests
 			Settings.MapStyle = 0;
 			MapForm form = NewMapForm("cache3", 12);
 			int before = Tiles().Length;
-			Until(() => Covered(form.Map));
+			Ui.Until(() => Covered(form.Map));
 			string[] road = Tiles().Skip(before).ToArray();
 
-			((MenuItem)Field(form, "satelliteMenuItem")).PerformClick();
+			((MenuItem)Ui.Field(form, "satelliteMenuItem")).PerformClick();
 			Assert.AreEqual(1, Settings.MapStyle);
 			Assert.AreEqual(MapStyle.Satellite, form.Map.MapStyle);
-			Until(() => Covered(form.Map));
+			Ui.Until(() => Covered(form.Map));
 			string[] satellite = Tiles().Skip(before + road.Length).ToArray();
 			CollectionAssert.AreEquivalent(road.Select(t => "a" + t.Substring(1)), satellite);
 			Assert.AreEqual(MapStyle.Satellite, NewMapForm("cache3", 12).Map.MapStyle, "the style is kept");
@@ -150,9 +142,9 @@ namespace Velmetor.Tests
 			Call(form, "ShowBuddyResults", new object[] { buddies });
 
 			Tap(form.Map, Lon + 0.002, Lat - 0.001);	// nothing there
-			Assert.IsFalse(((Panel)Field(form, "infoPanel")).Visible);
+			Assert.IsFalse(((Panel)Ui.Field(form, "infoPanel")).Visible);
 			Tap(form.Map, Lon - 0.002, Lat);
-			Assert.AreEqual("anna", ((Label)Field(form, "firstLabel")).Text);
+			Assert.AreEqual("anna", ((Label)Ui.Field(form, "firstLabel")).Text);
 			Assert.AreEqual(Lon - 0.002, form.Map.CenterGeoPoint.Longitude, 1e-6, "centred on the marker");
 
 			Point p = form.Map.CenterPoint;
@@ -172,14 +164,14 @@ namespace Velmetor.Tests
 			Assert.AreEqual(Lat, form.Map.CenterGeoPoint.Latitude, 1e-9);
 
 			Drag(form.Map, 60, 0);
-			Assert.IsFalse((bool)Field(form, "locked"));
+			Assert.IsFalse((bool)Ui.Field(form, "locked"));
 			Call(form, "VelmetorAPI_LocationUpdated", new Location(Lon + 0.001, Lat + 0.001, 5));
-			Arrow arrow = (Arrow)Field(form, "myArrow");
+			Arrow arrow = (Arrow)Ui.Field(form, "myArrow");
 			Assert.AreEqual(Lon + 0.001, arrow.GeoPoint.Longitude);
 			Assert.AreNotEqual(Lat + 0.001, form.Map.CenterGeoPoint.Latitude, "unlocked: the map stays");
 
-			Call(Field(form, "lockOnButton"), "OnClick", EventArgs.Empty);
-			Assert.IsTrue((bool)Field(form, "locked"));
+			Call(Ui.Field(form, "lockOnButton"), "OnClick", EventArgs.Empty);
+			Assert.IsTrue((bool)Ui.Field(form, "locked"));
 			Assert.AreEqual(Lon + 0.001, form.Map.CenterGeoPoint.Longitude, 1e-9);
 			Assert.AreEqual(Lat + 0.001, form.Map.CenterGeoPoint.Latitude, 1e-9);
 		}
@@ -190,8 +182,8 @@ namespace Velmetor.Tests
 			MapForm form = NewMapForm("cache6", 10);
 			Velmetor.SP.MapOptionsForm options = new Velmetor.SP.MapOptionsForm(api, form.Map);
 			Call(options, "MapOptionsForm_Load", options, EventArgs.Empty);
-			((ComboBox)Field(options, "tileCacheComboBox")).SelectedItem = 5;
-			((CheckBox)Field(options, "saveTopTilesCheckBox")).Checked = false;
+			((ComboBox)Ui.Field(options, "tileCacheComboBox")).SelectedItem = 5;
+			((CheckBox)Ui.Field(options, "saveTopTilesCheckBox")).Checked = false;
 			Call(options, "MapOptionsForm_Closing", options, new CancelEventArgs());
 			Assert.AreEqual(5, Settings.TileCacheMB);
 			Assert.IsFalse(Settings.SaveTopTiles);

@@ -23,17 +23,9 @@ namespace Velmetor.Tests
 		VelmetorAPISettings before;
 		readonly List<Location> fixes = new List<Location>();
 
-		static object Field(object o, string name) { return o.GetType().GetField(name, Any).GetValue(o); }
 		static void Call(object o, string name) { o.GetType().GetMethod(name, Any).Invoke(o, new object[] { null, EventArgs.Empty }); }
 		static string Device(string name) { return Path.Combine(ServerFixture.DeviceDir, name); }
 		static string Log() { string f = Path.Combine(ServerFixture.LogDir, "coredll.log"); return File.Exists(f) ? File.ReadAllText(f) : ""; }
-
-		static void Until(Func<bool> done)
-		{
-			DateTime end = DateTime.Now.AddSeconds(6);
-			while (!done() && DateTime.Now < end) { Application.DoEvents(); Thread.Sleep(20); }
-			Assert.IsTrue(done(), "timed out");
-		}
 
 		/// <summary>A receiver walking north-east from 55.8612,-4.2502 at 2.5 knots, course 36.</summary>
 		static string Nmea()
@@ -85,7 +77,7 @@ namespace Velmetor.Tests
 		{
 			bool gps = false;
 			Start("COM4:").GPSStatusChanged += delegate(bool available) { gps = available; };
-			Until(() => fixes.Count >= 2 && gps);
+			Ui.Until(() => fixes.Count >= 2 && gps);
 			Assert.AreEqual(55.8612, fixes[0].Latitude, 1e-4);
 			Assert.AreEqual(-4.2502, fixes[0].Longitude, 1e-4);
 			Assert.AreEqual(6, fixes[0].Radius, 1e-9, "HDOP 1.2");
@@ -99,7 +91,7 @@ namespace Velmetor.Tests
 		public void StopStopsTheEvents()
 		{
 			Start("COM4:");
-			Until(() => fixes.Count > 0);
+			Ui.Until(() => fixes.Count > 0);
 			api.Stop();
 			int count = fixes.Count;
 			Thread.Sleep(1200);
@@ -115,7 +107,7 @@ namespace Velmetor.Tests
 			File.WriteAllText(Device("wifi.txt"), "00:1a:2b:3c:4d:01 Cafe -55\n00:1A:2B:3C:4D:02 Hall -67\n");
 			File.WriteAllText(Device("cells.txt"), "234 10 1234 56001 -71\n234 10 1234 56002 -85\n");
 			Start("COM4:");
-			Until(() => api.WiFiApsLocatedThisSession == 2 && api.CellsLocatedThisSession == 2);
+			Ui.Until(() => api.WiFiApsLocatedThisSession == 2 && api.CellsLocatedThisSession == 2);
 			Assert.AreEqual(-55, api.AccessPointsFromScan["00:1A:2B:3C:4D:01"]);
 			Assert.AreEqual(-71, api.CellTowersFromScan["234-10-1234-56001"]);
 			api.Stop();
@@ -130,7 +122,7 @@ namespace Velmetor.Tests
 			File.WriteAllText(Device("cells.txt"), "310 1 1 1 -80\n");
 			fixes.Clear();
 			Start("NO GPS");
-			Until(() => fixes.Count > 0);
+			Ui.Until(() => fixes.Count > 0);
 			Assert.AreEqual(55.8612, fixes[0].Latitude, 3e-4);
 			Assert.AreEqual(-4.2502, fixes[0].Longitude, 3e-4);
 			Assert.AreEqual(0, api.WiFiApsLocatedThisSession + api.CellsLocatedThisSession);
@@ -145,18 +137,18 @@ namespace Velmetor.Tests
 			Start("NO GPS");
 			SP.PortForm form = new SP.PortForm(api);
 			form.Show();
-			ComboBox port = (ComboBox)Field(form, "gpsPortComboBox"), baud = (ComboBox)Field(form, "baudComboBox");
+			ComboBox port = (ComboBox)Ui.Field(form, "gpsPortComboBox"), baud = (ComboBox)Ui.Field(form, "baudComboBox");
 			CollectionAssert.AreEqual(new[] { "NO GPS", "Bluetooth", "COM1:", "COM4:" }, port.Items.Cast<ComPortDetails>().Select(p => p.Name));
 			port.SelectedIndex = 3;
 			baud.SelectedItem = "9600";
 			Call(form, "menuItem1_Click");
-			Until(() => fixes.Count > 0);
+			Ui.Until(() => fixes.Count > 0);
 			StringAssert.Contains("SetCommState COM4: 9600 baud", Log());
 
 			// Bluetooth: the picker (answered here) chooses the device, Done restarts with it.
 			form = new SP.PortForm(api);
 			form.Show();
-			port = (ComboBox)Field(form, "gpsPortComboBox");
+			port = (ComboBox)Ui.Field(form, "gpsPortComboBox");
 			port.SelectedIndex = 1;
 			System.Windows.Forms.Timer picker = new System.Windows.Forms.Timer { Interval = 100 };
 			picker.Tick += delegate
@@ -179,7 +171,7 @@ namespace Velmetor.Tests
 			Assert.AreEqual(0x000DB5314F22L, saved.BluetoothDeviceAddress);
 			Assert.AreEqual("BT-GPS", saved.BluetoothDeviceName);
 			fixes.Clear();
-			Until(() => fixes.Count > 0);
+			Ui.Until(() => fixes.Count > 0);
 			StringAssert.Contains("RegisterDevice COM9: btd.dll device " + BtAddress, Log());
 		}
 
@@ -194,7 +186,7 @@ namespace Velmetor.Tests
 				PPC.OptionsForm options = new PPC.OptionsForm(dash.VelmetorAPI, null, dash);
 				options.PowerMode = dash.PowerMode;
 				options.Show();
-				((RadioButton)Field(options, mode.ToString().ToLower() + "RadioButton")).Checked = true;
+				((RadioButton)Ui.Field(options, mode.ToString().ToLower() + "RadioButton")).Checked = true;
 				Call(options, "okMenuItem_Click");
 				dash.PowerMode = options.PowerMode;
 				options.Dispose();
@@ -205,7 +197,7 @@ namespace Velmetor.Tests
 			}
 			// The phone's Power form: keeping the device awake takes effect at once.
 			SP.PowerForm power = new SP.PowerForm(dash.VelmetorAPI);
-			((CheckBox)Field(power, "preventSuspendCheckBox")).Checked = true;
+			((CheckBox)Ui.Field(power, "preventSuspendCheckBox")).Checked = true;
 			Call(power, "doneMenuItem_Click");
 			settings.Load();
 			Assert.IsTrue(settings.PreventDeviceSuspend);

@@ -18,23 +18,6 @@ namespace Velmetor.Tests
 	{
 		const double Lat = 55.8612, Lon = -4.2502;
 
-		static object Field(object o, string name)
-		{
-			return o.GetType().GetField(name, BindingFlags.NonPublic | BindingFlags.Instance).GetValue(o);
-		}
-
-		/// <summary>Pumps the UI thread (where the look-ups report) until done() holds, for at most 5 s.</summary>
-		static void Until(Func<bool> done)
-		{
-			DateTime end = DateTime.Now.AddSeconds(5);
-			while (!done() && DateTime.Now < end)
-			{
-				Application.DoEvents();
-				Thread.Sleep(10);
-			}
-			Assert.IsTrue(done(), "timed out");
-		}
-
 		[Test]
 		public void SearchFormListsNearestFirstKeepsHistoryShowsOnMapCallsAndFindsNothingForAnUnknownWord()
 		{
@@ -47,28 +30,28 @@ namespace Velmetor.Tests
 			MapForm map = new MapForm(dash, api);
 			SearchForm form = new SearchForm(map, map);
 			form.Show();
-			TextBox text = (TextBox)Field(form, "searchTextBox");
-			ListView list = (ListView)Field(form, "resultsListBox");
+			TextBox text = (TextBox)Ui.Field(form, "searchTextBox");
+			ListView list = (ListView)Ui.Field(form, "resultsListBox");
 
 			text.Text = "zeppelin";
-			((MenuItem)Field(form, "searchMenuItem")).PerformClick();
-			Until(() => form.Text == "Velmetor");
+			((MenuItem)Ui.Field(form, "searchMenuItem")).PerformClick();
+			Ui.Until(() => form.Text == "Velmetor");
 			Assert.AreEqual("No results", list.Items[0].Text);
 
 			text.Text = "coffee";
-			((MenuItem)Field(form, "searchMenuItem")).PerformClick();
-			Until(() => form.Text == "Velmetor");
+			((MenuItem)Ui.Field(form, "searchMenuItem")).PerformClick();
+			Ui.Until(() => form.Text == "Velmetor");
 			Assert.AreEqual("coffee", File.ReadAllLines(Path.Combine(DashForm.startDir, "hist.hst"))[0]);
 			Assert.AreEqual(5, list.Items.Count);
 			Assert.AreEqual("240.30M , Buchanan Street Cafe - 0141 496 0105", list.Items[0].Text);
 			for (int i = 1; i < list.Items.Count; i++)
 				Assert.Less(((SearchListViewItem)list.Items[i - 1]).Result.Location.Radius, ((SearchListViewItem)list.Items[i]).Result.Location.Radius);
 
-			((MenuItem)Field(form, "callMenuItem")).PerformClick();
+			((MenuItem)Ui.Field(form, "callMenuItem")).PerformClick();
 			StringAssert.EndsWith("0141 496 0105\n", File.ReadAllText(Path.Combine(ServerFixture.LogDir, "phone.log")));
-			((MenuItem)Field(form, "mapMenuItem")).PerformClick();
-			Assert.AreEqual("Buchanan Street Cafe", ((Label)Field(map, "firstLabel")).Text);
-			Assert.AreEqual("150 Buchanan St, G1 2JX", ((Label)Field(map, "thirdLabel")).Text);
+			((MenuItem)Ui.Field(form, "mapMenuItem")).PerformClick();
+			Assert.AreEqual("Buchanan Street Cafe", ((Label)Ui.Field(map, "firstLabel")).Text);
+			Assert.AreEqual("150 Buchanan St, G1 2JX", ((Label)Ui.Field(map, "thirdLabel")).Text);
 		}
 
 		[Test]
@@ -85,7 +68,7 @@ namespace Velmetor.Tests
 				searcher.Start();
 				searcher.SetSearch("coffee", Lat, Lon, 10);
 				searcher.Start();
-				Until(() => completed == 1);
+				Ui.Until(() => completed == 1);
 				Thread.Sleep(200);
 				Application.DoEvents();
 				Assert.AreEqual(1, completed);
@@ -103,17 +86,17 @@ namespace Velmetor.Tests
 					f.SetValue(api, new Location(Lon, Lat, 20));	// a fix at George Square
 			DirectionsSearchForm form = new DirectionsSearchForm(api);
 			form.Show();
-			Assert.AreEqual("Current Location", ((ComboBox)Field(form, "fromComboBox")).Text);
-			((TextBox)Field(form, "toTextBox")).Text = "zeppelin hangar";
-			ComboBox to = (ComboBox)Field(form, "toComboBox");
-			MenuItem search = (MenuItem)Field(form, "searchMenuItem");
-			Until(() => to.Items.Count == 0);
+			Assert.AreEqual("Current Location", ((ComboBox)Ui.Field(form, "fromComboBox")).Text);
+			((TextBox)Ui.Field(form, "toTextBox")).Text = "zeppelin hangar";
+			ComboBox to = (ComboBox)Ui.Field(form, "toComboBox");
+			MenuItem search = (MenuItem)Ui.Field(form, "searchMenuItem");
+			Ui.Until(() => to.Items.Count == 0);
 			Assert.IsFalse(search.Enabled);
 
-			((TextBox)Field(form, "toTextBox")).Text = "Botanic Gardens";
-			Until(() => search.Enabled);
+			((TextBox)Ui.Field(form, "toTextBox")).Text = "Botanic Gardens";
+			Ui.Until(() => search.Enabled);
 			search.PerformClick();
-			Until(() => form.Route != null);
+			Ui.Until(() => form.Route != null);
 
 			Direction first = (Direction)form.Route.Directions[0], last = (Direction)form.Route.Directions[form.Route.Directions.Count - 1];
 			Assert.AreEqual(Lat, first.Location.Latitude, 1e-6);

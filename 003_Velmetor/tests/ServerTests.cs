@@ -42,13 +42,6 @@ namespace Velmetor.Tests
 			return api;
 		}
 
-		static void Until(Func<bool> done)
-		{
-			DateTime end = DateTime.Now.AddSeconds(8);
-			while (!done() && DateTime.Now < end) { Application.DoEvents(); Thread.Sleep(20); }
-			Assert.IsTrue(done(), "timed out");
-		}
-
 		static string[] Calls()
 		{
 			string log = Path.Combine(ServerFixture.LogDir, "velmetor.log");
@@ -74,7 +67,7 @@ namespace Velmetor.Tests
 			api.BeginSync(file);
 			if (cancel)
 				api.CancelSync();
-			Until(() => finished);
+			Ui.Until(() => finished);
 			return events;
 		}
 
@@ -195,7 +188,7 @@ namespace Velmetor.Tests
 			api.BuddiesFound += delegate(UserInfo[] users) { found = users; };
 			api.Settings.BuddyCheckingEnabled = true;
 			api.SetRequestRect(55.5, -4.5, 54.5, -3.5);
-			Until(() => found != null);
+			Ui.Until(() => found != null);
 			UserInfo near = found.Single(u => u.UserName == "near");
 			Assert.IsFalse(found.Any(u => u.UserName == "far"));
 			Assert.AreEqual(55.0, near.Location.Latitude);
@@ -222,7 +215,7 @@ namespace Velmetor.Tests
 			api.DebugReporter.Failed += delegate { failed = true; };
 			api.DebugReporter.SetDebugInfo(new Hashtable(), new Location(-4.25, 55.86, 5));
 			api.DebugReporter.Start();
-			Until(() => failed);
+			Ui.Until(() => failed);
 			Assert.IsFalse(Calls().Any(l => l.EndsWith(" offline")));
 		}
 
@@ -235,7 +228,7 @@ namespace Velmetor.Tests
 			Hashtable scan = PelnolorLib.Helpers.Tools.MergeNew(new Hashtable { { "234-10-7-9", -71 } }, new Hashtable { { "aa:bb:cc:00:00:03", -60 } });
 			api.DebugReporter.SetDebugInfo(scan, new Location(-4.2502, 55.8612, 5));
 			api.DebugReporter.Start();
-			Until(() => completed);
+			Ui.Until(() => completed);
 			string report = Directory.GetFiles(Path.Combine(ServerFixture.DataDir, "velmetor", "debug")).Select(File.ReadAllText)
 				.Single(r => r.Contains("aa:bb:cc:00:00:03"));
 			StringAssert.Contains("true\t55.8612\t-4.2502\t5", report);

@@ -73,7 +73,7 @@ namespace Velmetor.Tests
 				else if (dash != null && api == null && clock.ElapsedMilliseconds > 7000)	// after its automatic start
 				{
 					api = dash.VelmetorAPI;
-					MenuItem item = (MenuItem)typeof(DashForm).GetField("updateMenuItem", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(dash);
+					MenuItem item = (MenuItem)Ui.Field(dash, "updateMenuItem");
 					dash.BeginInvoke(new EventHandler(delegate { item.PerformClick(); }));
 				}
 				return false;

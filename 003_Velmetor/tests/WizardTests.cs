@@ -11,6 +11,19 @@ namespace Velmetor.Tests
 	/// <summary>Runs the program's Main on this thread while a timer answers its windows.</summary>
 	internal static class Ui
 	{
+		/// <summary>Pumps the UI thread (where the work reports) until done() holds, for at most 8 s.</summary>
+		public static void Until(Func<bool> done)
+		{
+			DateTime end = DateTime.Now.AddSeconds(8);
+			while (!done() && DateTime.Now < end) { Application.DoEvents(); Thread.Sleep(20); }
+			Assert.IsTrue(done(), "timed out");
+		}
+
+		public static object Field(object o, string name)
+		{
+			return o.GetType().GetField(name, BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Instance).GetValue(o);
+		}
+
 		public static Form Open(string typeName)
 		{
 			foreach (Form f in Application.OpenForms)
