@@ -107,10 +107,6 @@ void SystemIdleTimerReset(void) { record("SystemIdleTimerReset"); }
 
 int CeGetCurrentTrust(void) { record("CeGetCurrentTrust = 2"); return 2; }
 
-int ShowWindow(void *hWnd, int cmd) { record("ShowWindow %p %d", hWnd, cmd); return 1; }
-
-int SetForegroundWindow(void *hWnd) { record("SetForegroundWindow %p", hWnd); return 1; }
-
 #define SPI_GETPLATFORMTYPE 257
 /* SPI_GETPLATFORMTYPE writes "PocketPC", or "SmartPhone" when STUB_PLATFORM=SmartPhone, as UTF-16
    into pvParam (uiParam bytes long). */
@@ -129,14 +125,6 @@ int SystemParametersInfo(uint32_t action, uint32_t uiParam, void *pvParam, uint3
 	record("SystemParametersInfo SPI_GETPLATFORMTYPE = %s", p);
 	return n > strlen(p);
 }
-
-/* The wide-character names of the same calls, for declarations that name them. */
-void *LoadIconW(void *, const void *) __attribute__((alias("LoadIcon")));
-void *GetModuleHandleW(const void *) __attribute__((alias("GetModuleHandle")));
-int SetWindowTextW(void *, const void *) __attribute__((alias("SetWindowText")));
-uint32_t SendMessageW(void *, uint32_t, uintptr_t, intptr_t) __attribute__((alias("SendMessage")));
-uint32_t RegisterWindowMessageW(const void *) __attribute__((alias("RegisterWindowMessage")));
-int SystemParametersInfoW(uint32_t, uint32_t, void *, uint32_t) __attribute__((alias("SystemParametersInfo")));
 
 /* ---- Device stand-ins (H-POS): the GPS receiver's serial port, the Wi-Fi adapter and the phone's
    radio, kept in stubs/Devices/devices.c. ---- */
