@@ -19,16 +19,10 @@ namespace Velmetor.PPC {
 		private System.Windows.Forms.RadioButton lowRadioButton;
 		private System.Windows.Forms.RadioButton mediumRadioButton;
 		private System.Windows.Forms.RadioButton highRadioButton;
-		private PelnolorLib.VelmetorAPI api;
-		private Map map;
-		private DashForm dash;
 		private PowerMode powerMode;
 
 		public OptionsForm(PelnolorLib.VelmetorAPI api, Map map, DashForm dash) {
 			InitializeComponent();
-			this.api = api;
-			this.map = map;
-			this.dash = dash;
 		}
 
 		public PowerMode PowerMode {
