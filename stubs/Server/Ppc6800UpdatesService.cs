@@ -42,15 +42,10 @@ namespace Stubs.Server
                 .Select(p => p[1].Trim()).FirstOrDefault();
         }
 
-        /// <summary>Versions compare as decimal numbers ("1.05" &lt; "1.1"); others compare part by part.</summary>
+        /// <summary>Versions compare as decimal numbers ("1.05" &lt; "1.1").</summary>
         static int Compare(string a, string b)
         {
-            decimal x, y;
-            var inv = CultureInfo.InvariantCulture;
-            if (decimal.TryParse(a, NumberStyles.Number, inv, out x) && decimal.TryParse(b, NumberStyles.Number, inv, out y))
-                return x.CompareTo(y);
-            Version v, w;
-            return Version.TryParse(a, out v) && Version.TryParse(b, out w) ? v.CompareTo(w) : string.CompareOrdinal(a, b);
+            return decimal.Parse(a, CultureInfo.InvariantCulture).CompareTo(decimal.Parse(b, CultureInfo.InvariantCulture));
         }
 
         static void Reply(HttpListenerContext c, int status, XElement body)
