@@ -2,7 +2,6 @@
 // Updates.vb: operations PPC6800Hacks and ThreaderWM6Pro, document/literal, namespace http://tempuri.org/,
 // at its default endpoint). Each operation compares the version asked about with the latest version of
 // that product listed in data/updates.txt and answers "Current Version" or the newer version.
-using System;
 using System.Globalization;
 using System.IO;
 using System.Linq;
