@@ -19,7 +19,7 @@ namespace BST_GetAltitudeLib
 
     public class CAltitudeCalculation
     {
-        public const double StandardPressure = 1013.25;
+        const double StandardPressure = 1013.25;
 
         /// <summary>
         /// Reads the pressure from the sensor at deviceId on COM port comPort and turns it into an
