@@ -15,7 +15,7 @@ using PelnolorLib.Mapping;
 namespace Velmetor.Tests
 {
 	/// <summary>The map form with its map, layers and tiles from the stand-in tile service.</summary>
-	[TestFixture, Apartment(ApartmentState.STA)]
+	[TestFixture]
 	public class MapTests
 	{
 		const double Lat = 55.8612, Lon = -4.2502;

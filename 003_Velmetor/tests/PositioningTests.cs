@@ -14,7 +14,7 @@ using PelnolorLib.Helpers;
 namespace Velmetor.Tests
 {
 	/// <summary>Positioning with the device stand-ins (GPS on a serial or Bluetooth port, Wi-Fi, cells), GPS and power settings.</summary>
-	[TestFixture, Apartment(ApartmentState.STA)]
+	[TestFixture]
 	public class PositioningTests
 	{
 		const BindingFlags Any = BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Instance;

@@ -13,7 +13,7 @@ using Velmetor.PPC;
 namespace Velmetor.Tests
 {
 	/// <summary>Search and directions against the stand-in services (places around Glasgow's George Square).</summary>
-	[TestFixture, Apartment(ApartmentState.STA)]
+	[TestFixture]
 	public class SearchTests
 	{
 		const double Lat = 55.8612, Lon = -4.2502;

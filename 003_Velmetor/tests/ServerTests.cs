@@ -14,7 +14,7 @@ using Stubs.Server;
 namespace Velmetor.Tests
 {
 	/// <summary>The library's server services against the stand-in Velmetor server.</summary>
-	[TestFixture, Apartment(ApartmentState.STA)]
+	[TestFixture]
 	public class ServerTests
 	{
 		VelmetorAPISettings before;
