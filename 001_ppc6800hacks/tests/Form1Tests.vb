@@ -212,4 +212,11 @@ Public Class Form1Tests
         Assert.AreEqual(Path.GetDirectoryName(GetType(Form1).Assembly.Location), help.CurDir)
         StringAssert.Contains("Page 1", File.ReadAllText(Path.Combine(help.CurDir, "ppc6800hacks.htm")))
     End Sub
+
+    <Test>
+    Public Sub ExitClosesTheProgram()
+        Open()
+        F.Menu.MenuItems(1).PerformClick()
+        Assert.IsTrue(F.IsDisposed)
+    End Sub
 End Class
