@@ -1,83 +1,10 @@
 using System;
-using System.Diagnostics;
-using System.Reflection;
-using System.Threading;
 using System.Windows.Forms;
 using Microsoft.Win32;
 using NUnit.Framework;
 
 namespace Velmetor.Tests
 {
-	/// <summary>Runs the program's Main on this thread while a timer answers its windows.</summary>
-	internal static class Ui
-	{
-		/// <summary>Pumps the UI thread (where the work reports) until done() holds, for at most 8 s.</summary>
-		public static void Until(Func<bool> done)
-		{
-			DateTime end = DateTime.Now.AddSeconds(8);
-			while (!done() && DateTime.Now < end) { Application.DoEvents(); Thread.Sleep(20); }
-			Assert.IsTrue(done(), "timed out");
-		}
-
-		public static object Field(object o, string name)
-		{
-			return o.GetType().GetField(name, BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Instance).GetValue(o);
-		}
-
-		public static Form Open(string typeName)
-		{
-			foreach (Form f in Application.OpenForms)
-				if (f.GetType().Name == typeName && f.Visible)
-					return f;
-			return null;
-		}
-
-		public static void Click(Menu menu, string text)
-		{
-			foreach (MenuItem item in menu.MenuItems)
-			{
-				if (item.Text == text)
-					item.PerformClick();
-				else if (item.MenuItems.Count > 0)
-					Click(item, text);
-			}
-		}
-
-		/// <summary>Runs Main; step is called every 200 ms until it returns true. Fails unless the program ends within 30 s.</summary>
-		public static void RunMain(Func<Stopwatch, bool> step)
-		{
-			Exception error = null;
-			Stopwatch clock = Stopwatch.StartNew();
-			System.Windows.Forms.Timer timer = new System.Windows.Forms.Timer();
-			timer.Interval = 200;
-			bool done = false;
-			timer.Tick += delegate
-			{
-				try
-				{
-					if (clock.ElapsedMilliseconds > 30000)
-					{
-						timer.Stop();
-						throw new TimeoutException(done ? "the program did not end" : "the program did not get there");
-					}
-					done = done || step(clock);
-				}
-				catch (Exception e)
-				{
-					error = e;
-					Application.ExitThread();
-				}
-			};
-			ThreadExceptionEventHandler onError = (s, e) => { error = e.Exception; };
-			Application.ThreadException += onError;
-			timer.Start();
-			typeof(DashForm).GetMethod("Main", BindingFlags.NonPublic | BindingFlags.Static).Invoke(null, new object[] { new string[0] });
-			timer.Dispose();
-			Application.ThreadException -= onError;
-			Assert.IsNull(error, "" + error);
-		}
-	}
-
 	[TestFixture]
 	public class WizardTests
 	{
