@@ -4,7 +4,6 @@ using System.Drawing;
 using System.IO;
 using System.Linq;
 using System.Reflection;
-using System.Runtime.Serialization;
 using System.Threading;
 using System.Windows.Forms;
 using NUnit.Framework;
@@ -49,11 +48,8 @@ namespace Velmetor.Tests
 			Settings.Latitude = Lat;
 			Settings.Longitude = Lon;
 			Settings.UsingMenuZoom = false;
-			DashForm dash = (DashForm)FormatterServices.GetUninitializedObject(typeof(DashForm));
-			typeof(Form).GetConstructor(Type.EmptyTypes).Invoke(dash, null);
 			api = new VelmetorAPI(new VelmetorAPISettings(), Mode.NormalPhone);
-			typeof(DashForm).GetField("velmetorAPI", Any).SetValue(dash, api);
-			return new MapForm(dash, api);
+			return new MapForm(Ui.Dash(api), api);
 		}
 
 		static void Drag(Map map, int dx, int dy)

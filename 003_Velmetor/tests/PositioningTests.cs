@@ -4,7 +4,6 @@ using System.Globalization;
 using System.IO;
 using System.Linq;
 using System.Reflection;
-using System.Runtime.Serialization;
 using System.Threading;
 using System.Windows.Forms;
 using NUnit.Framework;
@@ -178,9 +177,8 @@ namespace Velmetor.Tests
 		[Test]
 		public void EachPowerModeRoundTripsThroughDashFormPowerMode()
 		{
-			DashForm dash = (DashForm)FormatterServices.GetUninitializedObject(typeof(DashForm));
 			VelmetorAPISettings settings = new VelmetorAPISettings();
-			typeof(DashForm).GetField("velmetorAPI", Any).SetValue(dash, new VelmetorAPI(settings, Mode.NormalPhone));
+			DashForm dash = Ui.Dash(new VelmetorAPI(settings, Mode.NormalPhone));
 			foreach (PPC.PowerMode mode in new[] { PPC.PowerMode.High, PPC.PowerMode.Low, PPC.PowerMode.Medium, PPC.PowerMode.Off })
 			{
 				PPC.OptionsForm options = new PPC.OptionsForm(dash.VelmetorAPI, null, dash);

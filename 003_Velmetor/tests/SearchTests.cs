@@ -1,7 +1,6 @@
 using System;
 using System.IO;
 using System.Reflection;
-using System.Runtime.Serialization;
 using System.Threading;
 using System.Windows.Forms;
 using NUnit.Framework;
@@ -23,11 +22,8 @@ namespace Velmetor.Tests
 		{
 			Settings.Latitude = Lat;
 			Settings.Longitude = Lon;
-			DashForm dash = (DashForm)FormatterServices.GetUninitializedObject(typeof(DashForm));
-			typeof(Form).GetConstructor(Type.EmptyTypes).Invoke(dash, null);
 			VelmetorAPI api = new VelmetorAPI(new VelmetorAPISettings(), Mode.NormalPhone);
-			typeof(DashForm).GetField("velmetorAPI", BindingFlags.NonPublic | BindingFlags.Instance).SetValue(dash, api);
-			MapForm map = new MapForm(dash, api);
+			MapForm map = new MapForm(Ui.Dash(api), api);
 			SearchForm form = new SearchForm(map, map);
 			form.Show();
 			TextBox text = (TextBox)Ui.Field(form, "searchTextBox");

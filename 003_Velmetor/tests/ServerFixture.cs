@@ -97,6 +97,15 @@ namespace Velmetor.Tests
 			Assert.IsTrue(done(), "timed out");
 		}
 
+		/// <summary>A dash holding only its API (the dash itself is not started), for the forms it opens.</summary>
+		public static DashForm Dash(PelnolorLib.VelmetorAPI api)
+		{
+			DashForm dash = (DashForm)System.Runtime.Serialization.FormatterServices.GetUninitializedObject(typeof(DashForm));
+			typeof(Form).GetConstructor(Type.EmptyTypes).Invoke(dash, null);
+			typeof(DashForm).GetField("velmetorAPI", BindingFlags.NonPublic | BindingFlags.Instance).SetValue(dash, api);
+			return dash;
+		}
+
 		public static object Field(object o, string name)
 		{
 			return o.GetType().GetField(name, BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Instance).GetValue(o);
