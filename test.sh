@@ -6,14 +6,14 @@ if [ -z "${DISPLAY:-}" ] && [ -z "${IN_XVFB:-}" ]; then
   IN_XVFB=1 exec xvfb-run -a -s "-screen 0 1024x768x24" "$0" "$@"
 fi
 export MONO_IOMAP=all
-# Programs reach the stand-in server (stubs/Server) through the standard proxy setting; the tests
-# start it in-process on this port.
-export http_proxy=http://127.0.0.1:8089/ no_proxy= PATH="$PWD/stubs/bin:$PATH"
 if ! dotnet build Suite.proj -nologo -v q -clp:ErrorsOnly; then
   echo "build failed"
   echo "0 passed, 1 failed"
   exit 1
 fi
+# Programs reach the stand-in server (stubs/Server) through the standard proxy setting; the tests
+# start it in-process on this port. The build above reaches the package registry directly.
+export http_proxy=http://127.0.0.1:8089/ no_proxy= PATH="$PWD/stubs/bin:$PATH"
 runner=$(ls ~/.nuget/packages/nunit.consolerunner/*/tools/nunit3-console.exe | tail -n 1)
 passed=0; failed=0
 for dll in $(find . -path '*/bin/Release/*Tests.dll' -not -path '*/obj/*' | sort); do
