@@ -2,13 +2,15 @@
 # Starts one program of the suite under Mono with what it needs from stubs/:
 #   ./run.sh 001 | 003 | 004 [program arguments]
 # It builds first if needed, starts the stand-in server on port 8089 unless something listens there,
-# puts stubs/bin (browser stand-in) on PATH, and runs on Xvfb when there is no display.
+# puts stubs/bin (browser stand-in) on PATH, sets the fonts (stubs/fonts.conf), and runs on Xvfb when
+# there is no display.
 set -u
 cd "$(dirname "$0")"
 root=$PWD
 part=${1:?usage: ./run.sh 001|003|004 [arguments]}; shift
 [ -f stubs/Server/bin/Release/StubServer.exe ] || dotnet build Suite.proj -nologo -v q || exit 1
 export MONO_IOMAP=all http_proxy=http://127.0.0.1:8089/ no_proxy= PATH="$root/stubs/bin:$PATH"
+export FONTCONFIG_FILE="$root/stubs/fonts.conf"   # the device's font for Mono's default family
 export STUB_LOG_DIR=${STUB_LOG_DIR:-/tmp/stubs-log} STUB_DEVICE_DIR=${STUB_DEVICE_DIR:-/tmp/stubs-device}
 mkdir -p "$STUB_LOG_DIR" "$STUB_DEVICE_DIR"
 if ! (exec 3<>/dev/tcp/127.0.0.1/8089) 2>/dev/null; then

@@ -5,7 +5,7 @@ cd "$(dirname "$0")"
 if [ -z "${DISPLAY:-}" ] && [ -z "${IN_XVFB:-}" ]; then
   IN_XVFB=1 exec xvfb-run -a -s "-screen 0 1024x768x24" "$0" "$@"
 fi
-export MONO_IOMAP=all
+export MONO_IOMAP=all FONTCONFIG_FILE="$PWD/stubs/fonts.conf"
 if ! dotnet build Suite.proj -nologo -v q -clp:ErrorsOnly; then
   echo "build failed"
   echo "0 passed, 1 failed"
