@@ -37,6 +37,8 @@ namespace PelnolorLib
 		private readonly AutoResetEvent buddyWake = new AutoResetEvent(false);
 		/// <summary>The server shows this user as visible (a position was sent since the last hide).</summary>
 		private bool visibleOnServer;
+		/// <summary>When the last position and the last SMS text went out (UTC).</summary>
+		private DateTime positionSentAt = DateTime.MinValue, smsSentAt = DateTime.MinValue;
 
 		/// <summary>While set, no server call is made. Kept in the settings.</summary>
 		public bool WorkOffline
@@ -229,8 +231,9 @@ namespace PelnolorLib
 
 		/// <summary>
 		/// Called at each new location: with Appear Visible on, the position goes to the server;
-		/// turned off, the server is told once to hide the user. With the SMS Tracker on, the server
-		/// texts the position to its number. Nothing while offline.
+		/// turned off, the server is told once to hide the user (at once). With the SMS Tracker on,
+		/// the server texts the position to its number. The position and the text each go out at
+		/// most once each LocationCheckFrequency seconds. Nothing while offline.
 		/// </summary>
 		partial void OnNewLocation(Location loc)
 		{
@@ -242,21 +245,34 @@ namespace PelnolorLib
 			{
 				if (settings.LocationTrackingEnabled && loc.IsValid)
 				{
-					Post("position", null, false, fix);
-					visibleOnServer = true;
+					if (Due(ref positionSentAt))
+					{
+						Post("position", null, false, fix);
+						visibleOnServer = true;
+					}
 				}
 				else if (!settings.LocationTrackingEnabled && visibleOnServer)
 				{
 					Post("hide", null, false);
 					visibleOnServer = false;
 				}
-				if (settings.SmsTrackerEnabled && settings.SmsTrackerNumber != "" && loc.IsValid)
+				if (settings.SmsTrackerEnabled && settings.SmsTrackerNumber != "" && loc.IsValid && Due(ref smsSentAt))
 					Post("sms", null, false, fix);
 			}
 			catch (Exception e)
 			{
 				SetStatus("Location not sent: " + e.Message);
 			}
+		}
+
+		/// <summary>True, and the time kept, when LocationCheckFrequency seconds have passed since sentAt.</summary>
+		private bool Due(ref DateTime sentAt)
+		{
+			DateTime now = DateTime.UtcNow;
+			if (now - sentAt < TimeSpan.FromSeconds(settings.LocationCheckFrequency))
+				return false;
+			sentAt = now;
+			return true;
 		}
 
 		/// <summary>

@@ -174,6 +174,25 @@ namespace Velmetor.Tests
 			StringAssert.StartsWith("07700 900123\ttexter is at 55.8612,-4.2502", texts[0]);
 		}
 
+		/// <summary>A fix at every GPS sentence: the position and the text go out once each LocationCheckFrequency seconds.</summary>
+		[Test]
+		public void PositionAndSmsGoOutAtMostOnceEachLocationCheckFrequency()
+		{
+			VelmetorAPI api = Api("pacer");
+			api.Settings.LocationTrackingEnabled = api.Settings.SmsTrackerEnabled = true;
+			api.Settings.SmsTrackerNumber = "07700 900456";
+			api.Settings.LocationCheckFrequency = 1;
+			for (int i = 0; i < 5; i++)
+				Fix(api, 55.86 + i / 1000.0, -4.25);
+			Func<int> texts = () => File.ReadAllLines(Path.Combine(ServerFixture.LogDir, "sms.log")).Count(l => l.Contains("pacer"));
+			Assert.AreEqual(1, Calls().Count(l => l == "position pacer"));
+			Assert.AreEqual(1, texts());
+			Thread.Sleep(1100);
+			Fix(api, 55.87, -4.25);
+			Assert.AreEqual(2, Calls().Count(l => l == "position pacer"));
+			Assert.AreEqual(2, texts());
+		}
+
 		[Test]
 		public void BuddiesInsideTheRectangleComeBackAndThoseOutsideDoNot()
 		{
