@@ -45,6 +45,7 @@ namespace Velmetor
 		private Label label4;
 		private Label label3;
 		private Timer ledTimer;
+		private Timer syncTimer;
 
 		private VelmetorAPI velmetorAPI;
 		private PelnolorLib.Helpers.ControlInvoker controlInvoker;
@@ -450,6 +451,8 @@ namespace Velmetor
 
 			ResetLEDs();
 			ledTimer.Enabled = true;
+			syncTimer.Enabled = Settings.AutoSync;
+			Settings.Debug = Settings.AlwaysDebug;
 
 			if (WakeUpAutomatically)
 			{
@@ -523,6 +526,7 @@ namespace Velmetor
 
 			//Initialize visibility if dash starts first
 			workOfflineMenuItem.Checked = velmetorAPI.WorkOffline;
+			UpdateApearVisibleButton();
 
 			doAutoStart();
 
@@ -908,6 +912,7 @@ namespace Velmetor
             this.label4 = new System.Windows.Forms.Label();
             this.label3 = new System.Windows.Forms.Label();
             this.ledTimer = new System.Windows.Forms.Timer();
+            this.syncTimer = new System.Windows.Forms.Timer();
             this.statusBar = new System.Windows.Forms.Label();
             this.animationPanel = new System.Windows.Forms.Panel();
             this.animationControl1 = new PelnolorLib.Helpers.AnimationControl();
@@ -1152,6 +1157,11 @@ namespace Velmetor
             // 
             this.ledTimer.Interval = 1000;
             this.ledTimer.Tick += new System.EventHandler(this.ledTimer_Tick);
+            // 
+            // syncTimer
+            // 
+            this.syncTimer.Interval = 60000;
+            this.syncTimer.Tick += new System.EventHandler(this.syncTimer_Tick);
             // 
             // statusBar
             // 
@@ -1786,6 +1796,7 @@ namespace Velmetor
 			DataSyncConfigForm dscf = new DataSyncConfigForm(this, velmetorAPI);
 
 			dscf.ShowDialog();
+			syncTimer.Enabled = Settings.AutoSync;
 			Win32Window.SetForegroundWindow(HWND);
 		}
 
@@ -1967,7 +1978,7 @@ namespace Velmetor
             mapForm.UpdateApearVisibleButton();
 		}
 
-		private void Velmetor_Activated(object sender, EventArgs e)
+		internal void Velmetor_Activated(object sender, EventArgs e)
 		{
 			// Activating the dash always hides the map form. On the first appearance after an
 			// automatic start, both windows are hidden.
@@ -2048,6 +2059,7 @@ namespace Velmetor
 		{
 			SP.DataAccessForm daf = new Velmetor.SP.DataAccessForm(velmetorAPI);
 			daf.ShowDialog();
+			syncTimer.Enabled = Settings.AutoSync;
 		}
 
 		private void powerMenuItem_Click(object sender, EventArgs e)

@@ -1311,6 +1311,10 @@ String.Format("{0:0,0}", ui.Radius) + "M";
         private void dashMenuItem_Click(object sender, System.EventArgs e)
         {
             this.dashForm.Show();
+            // Run the dashboard's activation here too (it hides this form and takes back the
+            // status line): under Mono, a dashboard hidden while still active, as after a start-up
+            // dialog, raises no Activated when shown again.
+            this.dashForm.Velmetor_Activated(this, e);
             // The dashboard's visibility button is refreshed as it is shown, since it may have
             // changed here.
             this.dashForm.UpdateApearVisibleButton();
