@@ -105,7 +105,14 @@ uint32_t RegisterWindowMessage(const void *name)
 
 void SystemIdleTimerReset(void) { record("SystemIdleTimerReset"); }
 
-int CeGetCurrentTrust(void) { record("CeGetCurrentTrust = 2"); return 2; }
+/* The device's trust level: STUB_TRUST (0 none, 1 run, 2 full), full trust when unset. */
+int CeGetCurrentTrust(void)
+{
+	const char *env = getenv("STUB_TRUST");
+	int trust = env && *env ? atoi(env) : 2;
+	record("CeGetCurrentTrust = %d", trust);
+	return trust;
+}
 
 #define SPI_GETPLATFORMTYPE 257
 /* SPI_GETPLATFORMTYPE writes "PocketPC", or "SmartPhone" when STUB_PLATFORM=SmartPhone, as UTF-16
