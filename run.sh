@@ -32,7 +32,8 @@ if [ -n "${DISPLAY:-}" ]; then
   mono "$exe" "$@"
 else
   # A device-sized screen whose window manager shows one full-screen window at a time, as the
-  # device does (forms are brought to the front and activated).
+  # device does (forms are brought to the front and activated), each under a title bar whose close
+  # button closes it, as the device's title bar ok does (a dialog with no control of its own to close it).
   xvfb-run -a -s "-screen 0 480x640x24" sh -c \
-    'command -v matchbox-window-manager >/dev/null && matchbox-window-manager -use_titlebar no & exec mono "$@"' sh "$exe" "$@"
+    'command -v matchbox-window-manager >/dev/null && matchbox-window-manager -use_titlebar yes & exec mono "$@"' sh "$exe" "$@"
 fi
