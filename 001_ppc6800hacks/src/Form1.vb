@@ -170,13 +170,21 @@ Public Class Form1
 
     Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
         ' With DWord kind the box text must parse as a 32-bit integer. Empty or non-numeric text
-        ' makes SetValue throw, and this handler does not catch it.
-        Registry.SetValue("HKEY_LOCAL_MACHINE\System\GWE", "cyHScr", TextBox2.Text, RegistryValueKind.DWord)
+        ' makes SetValue throw; the stored size stays and the user is told.
+        Try
+            Registry.SetValue("HKEY_LOCAL_MACHINE\System\GWE", "cyHScr", TextBox2.Text, RegistryValueKind.DWord)
+        Catch ex As Exception
+            System.Windows.Forms.MessageBox.Show("The thickness must be a whole number.", "Scrollbar")
+        End Try
     End Sub
 
     Private Sub Button3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button3.Click
         ' Same parsing rule as the horizontal scrollbar size.
-        Registry.SetValue("HKEY_LOCAL_MACHINE\System\GWE", "cxVScr", TextBox3.Text, RegistryValueKind.DWord)
+        Try
+            Registry.SetValue("HKEY_LOCAL_MACHINE\System\GWE", "cxVScr", TextBox3.Text, RegistryValueKind.DWord)
+        Catch ex As Exception
+            System.Windows.Forms.MessageBox.Show("The thickness must be a whole number.", "Scrollbar")
+        End Try
     End Sub
 
     Private Sub MenuItem3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem3.Click

@@ -40,8 +40,8 @@ Public Class Form1Tests
         Registry.SetValue(HKLM & key, name, value)
     End Sub
 
-    ''' <summary>Clicks the menu item, answers the message box it shows with the named button and returns the box's text.</summary>
-    Private Shared Function Answer(ByVal item As MenuItem, ByVal button As String) As String
+    ''' <summary>Clicks the menu item or button, answers the message box it shows with the named button and returns the box's text.</summary>
+    Private Shared Function Answer(ByVal item As Object, ByVal button As String) As String
         Dim text As String = Nothing
         Dim t As New Timer With {.Interval = 100}
         AddHandler t.Tick, Sub()
@@ -141,9 +141,11 @@ Public Class Form1Tests
             Assert.AreEqual(If(IsNumeric(p(6)), CObj(CInt(p(6))), p(6)), R(p(3), p(4)), row)
         Next
         CType(C("TabControl1"), TabControl).SelectedIndex = 0
-        C("TextBox2").Text = "wide"
-        Assert.Catch(Sub() CType(C("Button2"), Button).PerformClick())
-        Assert.AreEqual(15, R("System\GWE", "cyHScr"))
+        For Each entry In {"wide", ""}
+            C("TextBox2").Text = entry
+            Assert.AreEqual("The thickness must be a whole number.", Answer(C("Button2"), "OK"))
+            Assert.AreEqual(15, R("System\GWE", "cyHScr"))
+        Next
     End Sub
 
     <Test>
@@ -218,5 +220,7 @@ Public Class Form1Tests
         Open()
         F.Menu.MenuItems(1).PerformClick()
         Assert.IsTrue(F.IsDisposed)
+        ' Takes the quit message that Exit posts, so that later tests' message boxes stay open.
+        Application.DoEvents()
     End Sub
 End Class
