@@ -247,7 +247,7 @@ namespace WMRom_Customizer
 					listBox1.Items.Add(mySubKeyname);
 
 					RegistryKey skAlwaysOn1 = skAlwaysOn.OpenSubKey(mySubKeyname, true);
-					if (skAlwaysOn1.GetValue("AlwaysOn").ToString() == "1")
+					if (skAlwaysOn1.GetValue("AlwaysOn", "").ToString() == "1")
 					{
 						checkBox11.Checked = true;
 						listBox1.SelectedIndex = listBox1.Items.IndexOf(mySubKeyname);
@@ -774,7 +774,7 @@ namespace WMRom_Customizer
 			if((rkKB.OpenSubKey("Software\\OEM\\Qwerty",true))!=null)
 			{
 				RegistryKey skKB = rkKB.OpenSubKey("Software\\OEM\\Qwerty",true);
-				string checkValue = skKB.GetValue("Layout").ToString();
+				string checkValue = skKB.GetValue("Layout", "").ToString();
 				if (KBLayoutComboBox.Text == "Cingular")
 				{
 					skKB.SetValue("Layout", 263177, RegistryValueKind.DWord);
@@ -985,7 +985,7 @@ namespace WMRom_Customizer
 				rk32.SetValue("MountHidden", 0,RegistryValueKind.DWord);
 				rk32.SetValue("Order", 18,RegistryValueKind.DWord);
 				rk32.SetValue("LoadFlags", 1,RegistryValueKind.DWord);
-				rk32.SetValue("DriverPath", @"Drivers\\BuiltIn\\EXT_FLASHDRV",RegistryValueKind.String);
+				rk32.SetValue("DriverPath", @"Drivers\BuiltIn\EXT_FLASHDRV",RegistryValueKind.String);
 				
 				rk33.SetValue("MountHidden", 0,RegistryValueKind.DWord);
 				rk33.SetValue("Bootphase", 2,RegistryValueKind.DWord);
@@ -1151,9 +1151,8 @@ namespace WMRom_Customizer
 				int foldersplit = filepath2.Length;
 
 				// The chosen file is copied into \Windows under its own name and loaded from
-				// there. File.Copy without the overwrite flag throws when a file of that name
-				// already exists there.
-				System.IO.File.Copy(openFileDialog1.FileName, @"\Windows\" + filepath2[foldersplit-1]);
+				// there, replacing a file of that name that an earlier load left there.
+				System.IO.File.Copy(openFileDialog1.FileName, @"\Windows\" + filepath2[foldersplit-1], true);
 				document.Load(@"\Windows\" + filepath2[foldersplit-1]);
 
 				try 

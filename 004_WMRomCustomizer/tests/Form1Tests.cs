@@ -134,6 +134,15 @@ namespace WMRom_Customizer.Tests
 			Assert.AreEqual("internet", list.SelectedItem.ToString().ToLowerInvariant());
 			Assert.IsTrue(list.Enabled);
 			Assert.IsFalse(((Control)Control("comboBox2")).Enabled);
+
+			// A connection that holds no AlwaysOn value stops neither the list nor the tabs read after it.
+			Registry.LocalMachine.OpenSubKey(DeviceRegistry.Connections.Substring(LM.Length) + "\\GPRS", true).DeleteValue("AlwaysOn");
+			form.Dispose();
+			form = new Form1();
+			form.Show();
+			Assert.AreEqual(3, ((ListBox)Control("listBox1")).Items.Count);
+			Assert.IsTrue(((Control)Control("listBox1")).Enabled);
+			Assert.AreEqual(true, State("checkBox7"));
 		}
 
 		[Test]
@@ -168,6 +177,7 @@ namespace WMRom_Customizer.Tests
 				DeviceRegistry.Connections + "\\MMS", "AlwaysOn", 1, DeviceRegistry.Connections + "\\Internet", "AlwaysOn", 0,
 				CU + "ControlPanel\\Phone", "ShowSIM", 0, LM + "Security\\Policies\\Policies", "0000101a", 1,
 				LM + "System\\StorageManager\\Profiles\\MSFlash", "MountAsROM", 1, LM + "System\\StorageManager\\AutoLoad\\EXT_FLASHDRV", "Order", 18,
+				LM + "System\\StorageManager\\AutoLoad\\EXT_FLASHDRV", "DriverPath", "Drivers\\BuiltIn\\EXT_FLASHDRV",
 				LM + "System\\StorageManager\\Profiles\\EXT_FLASHDRV", "Folder", "Extended_ROM", LM + "SOFTWARE\\Drivers\\MSYSEXT", "Foreground", 1898553852 };
 			for (int i = 0; i < expected.Length; i += 3)
 				Assert.AreEqual(expected[i + 2], Registry.GetValue((string)expected[i], (string)expected[i + 1], null), expected[i + 1].ToString());
@@ -240,9 +250,12 @@ namespace WMRom_Customizer.Tests
 			Run("menuItem1_Click", pick: path);
 			CollectionAssert.AreEqual(new[] { "Configuration Complete, resetting device." }, shown);
 			Assert.IsTrue(File.Exists("/Windows/menu.provxml"));
+			// The same file again replaces the copy that the first load left in \Windows.
+			Run("menuItem1_Click", pick: path);
+			CollectionAssert.AreEqual(new[] { "Configuration Complete, resetting device." }, shown);
 			Assert.AreEqual(0, Registry.GetValue(LM + "System\\GWE\\Menu", "AniType", null));
 			Assert.AreEqual("fast", Registry.GetValue(LM + "System\\GWE\\Menu", "Note", null));
-			Assert.AreEqual(resets + 1, Log("coredll.log", resets + 1).Length);
+			Assert.AreEqual(resets + 2, Log("coredll.log", resets + 2).Length);
 		}
 
 		[Test]
