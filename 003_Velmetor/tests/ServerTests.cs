@@ -98,6 +98,53 @@ namespace Velmetor.Tests
 			Assert.AreEqual(DialogResult.OK, account.DialogResult);
 		}
 
+		/// <summary>
+		/// The data settings: the password is masked; a frequency that is no number says so and
+		/// changes no setting; a number saves them all.
+		/// </summary>
+		[Test]
+		public void DataSettingsMaskThePasswordAndSaveOnlyWithANumericFrequency()
+		{
+			VelmetorAPI api = Api(null);
+			Form owner = new Form();	// hidden while the dialog is open, shown again when it closes
+			PPC.DataSyncConfigForm form = new PPC.DataSyncConfigForm(owner, api);
+			form.Show();
+			Assert.AreEqual('*', ((TextBox)Ui.Field(form, "passwordTextBox")).PasswordChar);
+			((TextBox)Ui.Field(form, "userTextBox")).Text = "dora";
+			((CheckBox)Ui.Field(form, "autoSyncCheckBox")).Checked = false;
+			string shown = null;
+			foreach (string frequency in new[] { "", "30" })
+			{
+				((TextBox)Ui.Field(form, "frequencyTextBox")).Text = frequency;
+				using (System.Windows.Forms.Timer timer = new System.Windows.Forms.Timer { Interval = 100 })
+				{
+					timer.Tick += delegate
+					{
+						Form box = Ui.Open("MessageBoxForm");
+						if (box == null)
+							return;
+						shown = (string)Ui.Field(box, "msgbox_text");
+						box.DialogResult = DialogResult.OK;
+					};
+					timer.Start();
+					typeof(PPC.DataSyncConfigForm).GetMethod("saveButton_Click", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(form, new object[] { null, EventArgs.Empty });
+				}
+				if (frequency == "")
+				{
+					Assert.AreEqual("Please enter the number of seconds between location checks.", shown);
+					Assert.AreNotEqual("dora", api.Settings.User);
+					Assert.IsTrue(Settings.AutoSync);
+				}
+			}
+			VelmetorAPISettings saved = new VelmetorAPISettings();
+			saved.Load();
+			Assert.AreEqual("dora", saved.User);
+			Assert.AreEqual(30, saved.LocationCheckFrequency);
+			Assert.IsFalse(Settings.AutoSync);
+			Settings.AutoSync = true;
+			owner.Dispose();
+		}
+
 		[Test]
 		public void SyncUploadsWhatWasLocatedAndFillsTheAccessPointFile()
 		{

@@ -115,6 +115,7 @@ namespace Velmetor.PPC {
 			// 
 			this.passwordTextBox.Location = new System.Drawing.Point(105, 184);
 			this.passwordTextBox.Name = "passwordTextBox";
+			this.passwordTextBox.PasswordChar = '*';
 			this.passwordTextBox.Size = new System.Drawing.Size(112, 30);
 			this.passwordTextBox.TabIndex = 9;
 			// 
@@ -257,13 +258,17 @@ namespace Velmetor.PPC {
 		#endregion
 
 		private void saveButton_Click(object sender, System.EventArgs e) {
+			// The frequency is read first: empty or non-numeric text changes no setting.
+			int frequency;
+			if (!int.TryParse(frequencyTextBox.Text, out frequency)) {
+				MessageBox.Show("Please enter the number of seconds between location checks.");
+				return;
+			}
 			api.Settings.User = userTextBox.Text;
 			api.Settings.Password = passwordTextBox.Text;
 			Settings.AutoSync = autoSyncCheckBox.Checked;
 			api.Settings.DatabaseType = localRadioButton.Checked ? DatabaseTypes.Local : DatabaseTypes.Remote;
-			// int.Parse throws on empty or non-numeric text. By then the fields above are assigned
-			// and AutoSync is already in the registry, but Save and Close are not reached.
-			api.Settings.LocationCheckFrequency = int.Parse(frequencyTextBox.Text);
+			api.Settings.LocationCheckFrequency = frequency;
 
 			api.Settings.Save();
 			Close();
