@@ -154,8 +154,11 @@ namespace Velmetor
 					p.StartInfo.FileName = "http://www.mapvendor.example/downloads/SdkCerts.cab";
 					p.Start();
 					// Exit and return skip Initialise, so no warmup or progress threads are
-					// started for a process that is closing.
+					// started for a process that is closing. Exit does not stop the Run that
+					// follows, so the form lets itself close and closes as soon as it loads.
 					Application.Exit();
+					reallyClose = true;
+					Load += delegate { Close(); };
 					return;
 				}
 			}
@@ -1358,12 +1361,14 @@ namespace Velmetor
 				{
 					key = OpenNETCF.Win32.Registry.CurrentUser.CreateSubKey("ControlPanel\\Notifications\\{8ddf46e7-56ed-4750-9e58-afc6ce486d03}");
 					dw = (int)key.GetValue("Options", 0);
+					key.Close();
 					return dw == 0 ? false : true;
 				}
 				else
 				{
 					key = OpenNETCF.Win32.Registry.CurrentUser.CreateSubKey("ControlPanel\\Notifications\\{DDBD3B44-80B0-4b24-9DC4-839FEA6E559E}");
 					dw = (int)key.GetValue("Options", 0);
+					key.Close();
 					return dw == 0 ? false : true;
 				}
 			}
@@ -1375,13 +1380,13 @@ namespace Velmetor
 				{
 
 					key = OpenNETCF.Win32.Registry.CurrentUser.CreateSubKey("ControlPanel\\Notifications\\{8ddf46e7-56ed-4750-9e58-afc6ce486d03}");
-					key.SetValue("Options", value ? 0 : 8);
+					key.SetValue("Options", value ? 8 : 0);
 					key.Close();
 				}
 				else
 				{
 					key = OpenNETCF.Win32.Registry.CurrentUser.CreateSubKey("ControlPanel\\Notifications\\{DDBD3B44-80B0-4b24-9DC4-839FEA6E559E}");
-					key.SetValue("Options", value ? 0 : 9);
+					key.SetValue("Options", value ? 9 : 0);
 					key.Close();
 				}
 			}
@@ -1442,6 +1447,8 @@ namespace Velmetor
 						return LED_IMAGE;
 				
 				case PelnolorLib.ActiveType.GSM:
+				// Database activity flashes the phone LED, which goes back to the phone's image.
+				case PelnolorLib.ActiveType.Database:
 					if (gsmLED.Image == ERROR_LED_IMAGE)
 						return ERROR_LED_IMAGE;
 					if (available.Contains(PelnolorLib.ActiveType.GSM))

@@ -66,6 +66,17 @@ namespace Velmetor.Tests
 			Assert.AreEqual("alice", saved.User);
 		}
 
+		/// <summary>The dash's pop-up notification setting reads back as it was set.</summary>
+		[Test]
+		public void PopUpsReadBackAsSet()
+		{
+			foreach (bool on in new[] { true, false })
+			{
+				DashForm.PopUps = on;
+				Assert.AreEqual(on, DashForm.PopUps);
+			}
+		}
+
 		/// <summary>A later start with an account, on the dash, from what the last run kept.</summary>
 		static void LaterStart(string name, object value)
 		{
