@@ -692,6 +692,7 @@ String.Format("{0:0,0}", ui.Radius) + "M";
                     locked = false;
 
                     dashForm.UpdateChangeStatus("Hit 0 to center on your position");
+                    lockOnButton.Visible = true;
 
                     closestDetails = this.map.Search(GetMapSearchPoly(CompassDirection.South, p.X, p.Y), center, closestDetails, CompassDirection.South);
                     break;
@@ -704,6 +705,7 @@ String.Format("{0:0,0}", ui.Radius) + "M";
                     locked = false;
 
                     dashForm.UpdateChangeStatus("Hit 0 to center on your position");
+                    lockOnButton.Visible = true;
 
                     closestDetails = this.map.Search(GetMapSearchPoly(CompassDirection.West, p.X, p.Y), center, closestDetails, CompassDirection.West);
                     break;
@@ -716,6 +718,7 @@ String.Format("{0:0,0}", ui.Radius) + "M";
                     locked = false;
 
                     dashForm.UpdateChangeStatus("Hit 0 to center on your position");
+                    lockOnButton.Visible = true;
 
                     closestDetails = this.map.Search(GetMapSearchPoly(CompassDirection.East, p.X, p.Y), center, closestDetails, CompassDirection.East);
                     break;
@@ -1393,16 +1396,19 @@ String.Format("{0:0,0}", ui.Radius) + "M";
         /// <param name="results"></param>
         internal void ShowBuddyResults(UserInfo[] results)
         {
-            // New point IDs continue from the current number of buddies. The ID is stored in
-            // geoPointHashtable and set on the point, so selection can map back to a username.
+            // New buddies' point IDs continue from the current number of buddies; a buddy already
+            // shown keeps its ID. The ID is stored in geoPointHashtable and set on the point, so
+            // selection can map back to a username.
             int num = this.buddyResults.Count;
 
             // Loop through the new results
             for (int i = 0; i < results.Length; i++)
             {
+                int id = num;
                 // If the results are for a buddy that is already on the map, firstly remove it..
                 if (this.geoPointHashtable.ContainsKey(results[i].UserName))
                 {
+                    id = (int)this.geoPointHashtable[results[i].UserName];
                     // A buddy who is already shown is removed from the layer and both tables
                     // before being added again. Adding the same key twice to a Hashtable throws.
                     this.buddyLayer.removeGeoPoint(this.buddyLayer.GetGeoPoint((int)this.geoPointHashtable[results[i].UserName]));
@@ -1414,12 +1420,14 @@ String.Format("{0:0,0}", ui.Radius) + "M";
                 GeoPoint point = new GeoPoint(results[i].Location.Longitude,
                     results[i].Location.Latitude);
 
-                this.geoPointHashtable.Add(results[i].UserName, num);
+                this.geoPointHashtable.Add(results[i].UserName, id);
 
                 this.buddyLayer.addGeoPoint(point);
                 this.buddyResults.Add(results[i].UserName, results[i]);
-                // The ID is set after the point is added, then num is advanced for the next buddy.
-                point.setID(num++);
+                // The ID is set after the point is added; a new buddy advances num for the next one.
+                point.setID(id);
+                if (id == num)
+                    num++;
             }
 
             MapMode = MapMode.Browse;
@@ -1661,10 +1669,8 @@ String.Format("{0:0,0}", ui.Radius) + "M";
         private void directionsSearchMenuItem_Click(object sender, System.EventArgs e)
         {
             DirectionsSearchForm form = new DirectionsSearchForm(api);
-            if (form.ShowDialog() == DialogResult.OK)
-            {
-                return;
-            }
+            // The form closes either cancelled or with its route, whatever ShowDialog returns.
+            form.ShowDialog();
             
             if(form.Cancelled)
             {

@@ -6,6 +6,7 @@ using System.Linq;
 using System.Reflection;
 using System.Threading;
 using System.Windows.Forms;
+using Microsoft.Win32;
 using NUnit.Framework;
 using PelnolorLib;
 using PelnolorLib.BusinessObjects;
@@ -149,6 +150,14 @@ namespace Velmetor.Tests
 			Assert.AreEqual(1, search(CompassDirection.East).GeoPoint.getID());
 			Assert.AreEqual(2, search(CompassDirection.North).GeoPoint.getID());
 			Assert.IsNull(search(CompassDirection.West));
+
+			// Each of two buddies shown moves on its own: each marker keeps its own buddy.
+			Call(form, "ShowBuddyResults", new object[] { new[] { buddies[0] } });
+			Call(form, "ShowBuddyResults", new object[] { new[] { buddies[1] } });
+			Tap(form.Map, Lon - 0.002, Lat);
+			Assert.AreEqual("anna", ((Label)Ui.Field(form, "firstLabel")).Text);
+			Tap(form.Map, Lon - 0.0005, Lat + 0.0002);
+			Assert.AreEqual("east", ((Label)Ui.Field(form, "firstLabel")).Text);
 		}
 
 		[Test]
@@ -186,6 +195,37 @@ namespace Velmetor.Tests
 			Assert.AreEqual(500, form.Map.mapTiles.tileCache.MaxCachedFiles);
 			Assert.IsFalse(form.Map.mapTiles.tileCache.SaveTopTiles);
 			Settings.SaveTopTiles = true;
+
+			// A stored size that is not offered stays; with no stored location, the cache that the
+			// load finds in main memory moves to the card chosen.
+			Settings.TileCacheMB = 3;
+			Registry.LocalMachine.CreateSubKey(@"Software\Velmetor").DeleteValue("TileCacheLocation");
+			Directory.CreateDirectory("/program files/velmetor/temp");
+			File.WriteAllText("/program files/velmetor/temp/t.png", "");
+			Directory.CreateDirectory("/test card");
+			try
+			{
+				options = new Velmetor.SP.MapOptionsForm(api, form.Map);
+				Call(options, "MapOptionsForm_Load", options, EventArgs.Empty);
+				ComboBox location = (ComboBox)Ui.Field(options, "locationComboBox");
+				Assert.AreEqual(0, location.SelectedIndex);
+				location.SelectedItem = "test card";
+				using (System.Windows.Forms.Timer yes = new System.Windows.Forms.Timer { Interval = 100 })
+				{
+					yes.Tick += delegate { if (Ui.Open("MessageBoxForm") != null) Ui.Open("MessageBoxForm").DialogResult = DialogResult.Yes; };
+					yes.Start();
+					Call(options, "MapOptionsForm_Closing", options, new CancelEventArgs());
+				}
+				Assert.AreEqual(3, Settings.TileCacheMB);
+				Assert.AreEqual("\\test card\\program files\\velmetor\\temp", Settings.TileCacheLocation);
+				Assert.IsTrue(File.Exists("/test card/program files/velmetor/temp/t.png"));
+				Assert.AreEqual(Settings.TileCacheLocation, form.Map.mapTiles.tileCache.CachePath);
+			}
+			finally
+			{
+				Directory.Delete("/program files", true);
+				Directory.Delete("/test card", true);
+			}
 		}
 	}
 }

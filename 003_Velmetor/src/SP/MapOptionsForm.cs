@@ -183,18 +183,21 @@ namespace Velmetor.SP
 		private void MapOptionsForm_Closing(object sender, System.ComponentModel.CancelEventArgs e)
 		{
 			Settings.SaveTopTiles = saveTopTilesCheckBox.Checked;
-			// Throws if no tile size is selected, since SelectedItem is then null.
-			Settings.TileCacheMB = (int)tileCacheComboBox.SelectedItem;
+			// With no tile size selected (a stored size that is not allowed), the stored size stays.
+			if (tileCacheComboBox.SelectedItem != null)
+				Settings.TileCacheMB = (int)tileCacheComboBox.SelectedItem;
 			// The cache holds 100 files per megabyte, so 5 MB allows 500 files.
 			map.mapTiles.tileCache.MaxCachedFiles = 100 * Settings.TileCacheMB;
 			map.mapTiles.tileCache.SaveTopTiles = Settings.SaveTopTiles;
 			string oldCacheLoc = null;
 			string newCacheLoc = null;
+			// With no stored location the cache is where the load found it.
+			string cacheLoc = Settings.TileCacheLocation != "" ? Settings.TileCacheLocation : Tools.LocateTileCache();
 			if (locationComboBox.SelectedIndex == 0)
 			{
-				if (Settings.TileCacheLocation != "\\program files\\velmetor\\temp")
+				if (cacheLoc != "\\program files\\velmetor\\temp")
 				{
-					oldCacheLoc = Settings.TileCacheLocation;
+					oldCacheLoc = cacheLoc;
 					newCacheLoc = "\\program files\\velmetor\\temp";
 				}
 			}
@@ -202,9 +205,9 @@ namespace Velmetor.SP
 			{
 				string[] cardDirs = Tools.GetStorageCardDirectories();
 				string dir = cardDirs[locationComboBox.SelectedIndex - 1].ToLower();
-				if (Settings.TileCacheLocation != dir.ToLower() + "\\program files\\velmetor\\temp")
+				if (cacheLoc != dir.ToLower() + "\\program files\\velmetor\\temp")
 				{
-					oldCacheLoc = Settings.TileCacheLocation;
+					oldCacheLoc = cacheLoc;
 					newCacheLoc = dir.ToLower() + "\\program files\\velmetor\\temp";
 				}
 			}
