@@ -14,6 +14,9 @@ namespace PelnolorLib.Helpers
 
 		public string Name { get { return name; } }
 
+		/// <summary>The port's driver, the last part of its driver key.</summary>
+		public string Description { get { return description; } }
+
 		public override string ToString()
 		{
 			return description == null || description == "" ? name : name + " " + description;

@@ -86,9 +86,9 @@ namespace Velmetor.Wizard
 			// only do BT for now.
 			foreach (ComPortDetails pd in ports)
 			{
-				// Only a port whose Name is exactly "BTOBSerial" passes, so btports is either
-				// empty or holds the single character at index 3 of that name.
-				if (pd.Name == "BTOBSerial")
+				// A Bluetooth serial port's driver is BTOBSerial; the character at index 3 of its
+				// name "COMn:" is its port number n, tried first.
+				if (pd.Description == "BTOBSerial")
 				{
 					btports += pd.Name.Substring(3,1);
 				}
