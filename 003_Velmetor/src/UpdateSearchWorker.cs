@@ -62,7 +62,8 @@ namespace Velmetor
 			req = (HttpWebRequest) System.Net.HttpWebRequest.Create(url);
 			req.Method = "HEAD";
 
-			DateTime ignoreTime = DateTime.Now;
+			// With no local file to compare with, any installer on the server is an update.
+			DateTime ignoreTime = DateTime.MinValue;
 
 
 			if (File.Exists(filePath))

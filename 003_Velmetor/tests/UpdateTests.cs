@@ -118,7 +118,7 @@ namespace Velmetor.Tests
 		}
 
 		[Test]
-		public void NotModifiedAndNotNewerFindNoUpdate()
+		public void NotModifiedFindsNoUpdateAndWithoutTheProgramTheInstallerIsOne()
 		{
 			DateTime program = DateTime.Now.AddDays(-10);
 			// Not newer than the program (+30 hours): the server answers 304 to If-Modified-Since.
@@ -127,11 +127,11 @@ namespace Velmetor.Tests
 			UpdateSearchWorker worker = Check(program, out outcome);
 			Assert.AreEqual("Completed", outcome);
 			Assert.IsFalse(worker.UpdateAvailable);
-			// No program to compare with: no If-Modified-Since, and a file older than now is no update.
+			// No program to compare with: no If-Modified-Since, and the installer on the server is an update.
 			worker = Check(null, out outcome);
 			Assert.AreEqual("Completed", outcome);
-			Assert.IsFalse(worker.UpdateAvailable);
-			Assert.AreEqual(0, worker.Size);
+			Assert.IsTrue(worker.UpdateAvailable);
+			Assert.AreEqual(3 * 1024 * 1024 / 2, worker.Size);
 		}
 
 		[Test]
