@@ -172,7 +172,7 @@ namespace Velmetor
          //Forward geocoding
          if (fromTextBox.Text != lastFromSearchText)
          {
-            if (fromTextBox.Text.ToLower() == "current")
+            if (fromTextBox.Text.ToLower() == "current" && lastloc != null)
             {
                fromLocations = new GeoLocation[] { new GeoLocation("Current Location", lastloc.Latitude, lastloc.Longitude) };
                setPageItems();
@@ -438,7 +438,7 @@ namespace Velmetor
 
          GeoLocation fromLoc;
 
-         if (fromTextBox.Text.ToLower() == "current")
+         if (fromTextBox.Text.ToLower() == "current" && lastloc != null)
          {
             if (api.LastLocation.IsValid)
             {
@@ -471,6 +471,9 @@ namespace Velmetor
          {
             toGeoCoder.Cancel();
             fromGeoCoder.Cancel();
+            // A look-up cut short here is started again at the next tick.
+            if (toSearching) lastToSearchText = null;
+            if (fromSearching) lastFromSearchText = null;
             initGeoCoders();
          }
          catch (NullReferenceException)
@@ -486,7 +489,9 @@ namespace Velmetor
 
       private void fromTextBox_TextChanged(object sender, EventArgs e)
       {
-         if (fromTextBox.Text.ToLower() == "current")
+         // "Current" is the current location only when the form opened with one; otherwise it is
+         // looked up as a place.
+         if (fromTextBox.Text.ToLower() == "current" && lastloc != null)
          {
             fromSearching = false;
             this.fromLocations = new GeoLocation[] { new GeoLocation("Current Location", lastloc.Latitude, lastloc.Longitude)};

@@ -104,6 +104,22 @@ namespace Velmetor.Tests
 				sum += d.Distance;
 			Assert.AreEqual(sum.ToString("0.##", System.Globalization.CultureInfo.InvariantCulture) + " mile", form.Route.TotalDistance);
 			Assert.AreEqual("Botanic Gardens", Settings.LastDirectionToSearch);
+
+			// From edited while To is looked up: To is looked up again.
+			form = new DirectionsSearchForm(api);
+			form.Show();
+			Ui.Until(() => (bool)Ui.Field(form, "toSearching"));
+			((TextBox)Ui.Field(form, "fromTextBox")).Text = "Botanic Gardens";
+			search = (MenuItem)Ui.Field(form, "searchMenuItem");
+			Ui.Until(() => search.Enabled);
+			form.Dispose();
+
+			// Opened without a location, "current" is looked up as a place.
+			form = new DirectionsSearchForm(new VelmetorAPI(new VelmetorAPISettings(), Mode.NormalPhone));
+			form.Show();
+			((TextBox)Ui.Field(form, "fromTextBox")).Text = "current";
+			Ui.Until(() => "current" == (string)Ui.Field(form, "lastFromSearchText"));
+			form.Dispose();
 		}
 	}
 }
