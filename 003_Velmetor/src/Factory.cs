@@ -23,13 +23,17 @@ namespace Velmetor
         public static Bitmap MakeBitmap(Stream s, bool throwOnFail)
         {
             Bitmap b = null;
+            long start = s.CanSeek ? s.Position : 0;
             // give 3 passes to comp for the heck of it.
             // hopefully pass 3 (after you've cleared the cache) is never reached
             for (int i = 0; i < 3; i++)
             {
                 try
                 {
-                    // Any exception counts as a failed attempt.
+                    // Any exception counts as a failed attempt. A retry reads the image from
+                    // where the first attempt began.
+                    if (i > 0)
+                        s.Position = start;
                     b = new Bitmap(s);
                 }
                 catch (Exception)

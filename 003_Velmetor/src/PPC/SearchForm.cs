@@ -398,6 +398,10 @@ namespace Velmetor.PPC
 				return;
 			}
 
+			// An empty query is neither kept in the history nor searched.
+			if (searchTextBox.Text.Length == 0)
+				return;
+
 			// Removes a case-insensitive duplicate so a repeated query moves to the top instead of
 			// appearing twice.
 			foreach (string it in searchCombBox.Items)

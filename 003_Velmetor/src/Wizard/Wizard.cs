@@ -39,6 +39,7 @@ namespace Velmetor.Wizard
                 {
                     WelcomeWizardForm welcome = new WelcomeWizardForm();
                     welcome.ShowDialog();
+                    welcome.Dispose();
 
                     // Cancel on the welcome screen is the only way out before the end; settings
                     // are not saved on this path.
@@ -53,6 +54,7 @@ namespace Velmetor.Wizard
                 {
                     GPSWizardForm gpsFrm = new GPSWizardForm(velmetorAPI);
                     gpsFrm.ShowDialog();
+                    gpsFrm.Dispose();
 
                     if (gpsFrm.WizardOption == WizardForm.WizardResult.Cancel)
                     {
@@ -66,6 +68,7 @@ namespace Velmetor.Wizard
                     {
                         ManualGPSWizardForm manualGPS = new ManualGPSWizardForm(velmetorAPI);
                         manualGPS.ShowDialog();
+                        manualGPS.Dispose();
 
                         if (manualGPS.WizardOption == WizardForm.WizardResult.Cancel)
                         {
@@ -81,6 +84,7 @@ namespace Velmetor.Wizard
                 {
                     VirtualWizardForm virtualServerForm = new VirtualWizardForm(velmetorAPI);
                     virtualServerForm.ShowDialog();
+                    virtualServerForm.Dispose();
 
                     step = (virtualServerForm.WizardOption == WizardForm.WizardResult.Cancel) ? WizardStep.Gps : WizardStep.Account;
                 }
@@ -88,6 +92,7 @@ namespace Velmetor.Wizard
                 {
                     AccountWizardForm accountFrm = new AccountWizardForm(velmetorAPI);
                     accountFrm.ShowDialog();
+                    accountFrm.Dispose();
 
                     step = (accountFrm.WizardOption == WizardForm.WizardResult.Cancel) ? WizardStep.VirtualServer : WizardStep.Complete;
                 }
@@ -98,6 +103,7 @@ namespace Velmetor.Wizard
 
                     if (completeFrm.WizardOption == WizardForm.WizardResult.Cancel)
                     {
+                        completeFrm.Dispose();
                         step = WizardStep.Account;
                     }
                     else
