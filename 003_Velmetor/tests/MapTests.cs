@@ -210,12 +210,8 @@ namespace Velmetor.Tests
 				ComboBox location = (ComboBox)Ui.Field(options, "locationComboBox");
 				Assert.AreEqual(0, location.SelectedIndex);
 				location.SelectedItem = "test card";
-				using (System.Windows.Forms.Timer yes = new System.Windows.Forms.Timer { Interval = 100 })
-				{
-					yes.Tick += delegate { if (Ui.Open("MessageBoxForm") != null) Ui.Open("MessageBoxForm").DialogResult = DialogResult.Yes; };
-					yes.Start();
-					Call(options, "MapOptionsForm_Closing", options, new CancelEventArgs());
-				}
+				Assert.AreEqual("Copy current cache files to new location?",
+					Ui.Answer(() => Call(options, "MapOptionsForm_Closing", options, new CancelEventArgs()), DialogResult.Yes));
 				Assert.AreEqual(3, Settings.TileCacheMB);
 				Assert.AreEqual("\\test card\\program files\\velmetor\\temp", Settings.TileCacheLocation);
 				Assert.IsTrue(File.Exists("/test card/program files/velmetor/temp/t.png"));

@@ -119,6 +119,26 @@ namespace Velmetor.Tests
 			return null;
 		}
 
+		/// <summary>Runs the action while a timer answers the message box it shows with the reply; returns the box's text.</summary>
+		public static string Answer(Action action, DialogResult reply)
+		{
+			string text = null;
+			using (System.Windows.Forms.Timer timer = new System.Windows.Forms.Timer { Interval = 100 })
+			{
+				timer.Tick += delegate
+				{
+					Form box = Open("MessageBoxForm");
+					if (box == null)
+						return;
+					text = (string)Field(box, "msgbox_text");	// Mono's message box keeps its text here
+					box.DialogResult = reply;
+				};
+				timer.Start();
+				action();
+			}
+			return text;
+		}
+
 		public static void Click(Menu menu, string text)
 		{
 			foreach (MenuItem item in menu.MenuItems)

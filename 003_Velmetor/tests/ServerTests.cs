@@ -112,23 +112,11 @@ namespace Velmetor.Tests
 			Assert.AreEqual('*', ((TextBox)Ui.Field(form, "passwordTextBox")).PasswordChar);
 			((TextBox)Ui.Field(form, "userTextBox")).Text = "dora";
 			((CheckBox)Ui.Field(form, "autoSyncCheckBox")).Checked = false;
-			string shown = null;
 			foreach (string frequency in new[] { "", "30" })
 			{
 				((TextBox)Ui.Field(form, "frequencyTextBox")).Text = frequency;
-				using (System.Windows.Forms.Timer timer = new System.Windows.Forms.Timer { Interval = 100 })
-				{
-					timer.Tick += delegate
-					{
-						Form box = Ui.Open("MessageBoxForm");
-						if (box == null)
-							return;
-						shown = (string)Ui.Field(box, "msgbox_text");
-						box.DialogResult = DialogResult.OK;
-					};
-					timer.Start();
-					typeof(PPC.DataSyncConfigForm).GetMethod("saveButton_Click", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(form, new object[] { null, EventArgs.Empty });
-				}
+				string shown = Ui.Answer(() => typeof(PPC.DataSyncConfigForm).GetMethod("saveButton_Click", BindingFlags.NonPublic | BindingFlags.Instance)
+					.Invoke(form, new object[] { null, EventArgs.Empty }), DialogResult.OK);
 				if (frequency == "")
 				{
 					Assert.AreEqual("Please enter the number of seconds between location checks.", shown);
