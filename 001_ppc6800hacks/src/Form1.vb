@@ -68,14 +68,14 @@ Public Class Form1
         SMSTextVar = Registry.GetValue("HKEY_LOCAL_MACHINE\Software\Microsoft\Inbox\Svc\SMS", "MessageSent", Nothing)
         TextBox1.Text = SMSTextVar
 
-        Dim ScrollBaraVar As String
+        Dim HScrollBarVar As String
         ' A DWord value comes back as Int32 and shows in decimal, so 13 shows as "13".
-        ScrollBaraVar = Registry.GetValue("HKEY_LOCAL_MACHINE\System\GWE", "cyHScr", Nothing)
-        TextBox2.Text = ScrollBaraVar
+        HScrollBarVar = Registry.GetValue("HKEY_LOCAL_MACHINE\System\GWE", "cyHScr", Nothing)
+        TextBox2.Text = HScrollBarVar
 
-        Dim ScrollBaraVar2 As String
-        ScrollBaraVar2 = Registry.GetValue("HKEY_LOCAL_MACHINE\System\GWE", "cxVScr", Nothing)
-        TextBox3.Text = ScrollBaraVar2
+        Dim VScrollBarVar As String
+        VScrollBarVar = Registry.GetValue("HKEY_LOCAL_MACHINE\System\GWE", "cxVScr", Nothing)
+        TextBox3.Text = VScrollBarVar
 
         Dim OrientationVar As Int32
         ' A missing value reads as 0, so the combo shows Landscape and its handler writes 0.
