@@ -10,7 +10,7 @@ namespace Plugins
     {
         private string deviceAddr = "";
         private string comPort = "";
-        private string txtAirportCode = "";
+        private string airportCode = "";
         private bool getPref = false;
 
         public string GetName()
@@ -32,7 +32,7 @@ namespace Plugins
             // overflows a byte and throws.
             byte comPortVal = Convert.ToByte(comPort);
 
-            return altCal.GetAltitude(txtAirportCode, deviceId, comPortVal, getPref).V_fAltitude;
+            return altCal.GetAltitude(airportCode, deviceId, comPortVal, getPref).V_fAltitude;
         }
 
         /// <summary>
@@ -49,11 +49,11 @@ namespace Plugins
             long deviceId = Convert.ToInt64(deviceAddr, 16);
             byte comPortVal = Convert.ToByte(comPort);
 
-            txtAirportCode = (string)info["airport"];
+            airportCode = (string)info["airport"];
             getPref = (bool)info["pref"];
 
             CAltitudeCalculation altCal = new CAltitudeCalculation();
-            return altCal.GetAltitude(txtAirportCode, deviceId, comPortVal, getPref).V_fAltitude;
+            return altCal.GetAltitude(airportCode, deviceId, comPortVal, getPref).V_fAltitude;
         }
 
         public void ShowSettingsDialog()
@@ -94,9 +94,8 @@ namespace Plugins
             lblAirportCode.Size = new System.Drawing.Size(160, 20);
             lblAirportCode.Location = new System.Drawing.Point(0, 80);
 
-            // This local hides the field of the same name, so the field is reached through this.
             TextBox txtAirportCode = new TextBox();
-            txtAirportCode.Text = this.txtAirportCode;
+            txtAirportCode.Text = airportCode;
             txtAirportCode.Size = new System.Drawing.Size(160, 20);
             txtAirportCode.Location = new System.Drawing.Point(0, 100);
 
@@ -122,7 +121,7 @@ namespace Plugins
             // Update properties after dialog is closed
             deviceAddr = txtDevAddr.Text;
             comPort = txtCOMPort.Text;
-            this.txtAirportCode = txtAirportCode.Text;
+            airportCode = txtAirportCode.Text;
             getPref = chkGetPref.Checked;
 
             form.Dispose();
