@@ -43,9 +43,9 @@ namespace WMRom_Customizer
 		private System.Windows.Forms.ComboBox comboBox1;
 		private System.Windows.Forms.CheckBox checkBox3;
 		private System.Windows.Forms.CheckBox checkBox1;
-		private System.Windows.Forms.Label zule0;
-		private System.Windows.Forms.Label zule2;
-		private System.Windows.Forms.Label zule1;
+		private System.Windows.Forms.Label glyphCacheLabel;
+		private System.Windows.Forms.Label filterCacheLabel;
+		private System.Windows.Forms.Label fatfsCacheLabel;
 		private System.Windows.Forms.CheckBox checkBox6;
 		private System.Windows.Forms.CheckBox checkBox5;
 		private System.Windows.Forms.CheckBox checkBox4;
@@ -95,9 +95,9 @@ namespace WMRom_Customizer
 			this.label9 = new System.Windows.Forms.Label();
 			this.label8 = new System.Windows.Forms.Label();
 			this.Performance = new System.Windows.Forms.TabPage();
-			this.zule2 = new System.Windows.Forms.Label();
-			this.zule1 = new System.Windows.Forms.Label();
-			this.zule0 = new System.Windows.Forms.Label();
+			this.filterCacheLabel = new System.Windows.Forms.Label();
+			this.fatfsCacheLabel = new System.Windows.Forms.Label();
+			this.glyphCacheLabel = new System.Windows.Forms.Label();
 			this.comboBox3 = new System.Windows.Forms.ComboBox();
 			this.comboBox2 = new System.Windows.Forms.ComboBox();
 			this.comboBox1 = new System.Windows.Forms.ComboBox();
@@ -294,9 +294,9 @@ namespace WMRom_Customizer
 			// 
 			// Performance
 			// 
-			this.Performance.Controls.Add(this.zule2);
-			this.Performance.Controls.Add(this.zule1);
-			this.Performance.Controls.Add(this.zule0);
+			this.Performance.Controls.Add(this.filterCacheLabel);
+			this.Performance.Controls.Add(this.fatfsCacheLabel);
+			this.Performance.Controls.Add(this.glyphCacheLabel);
 			this.Performance.Controls.Add(this.comboBox3);
 			this.Performance.Controls.Add(this.comboBox2);
 			this.Performance.Controls.Add(this.comboBox1);
@@ -307,26 +307,26 @@ namespace WMRom_Customizer
 			this.Performance.Size = new System.Drawing.Size(234, 219);
 			this.Performance.Text = "Performance";
 			// 
-			// zule2
+			// filterCacheLabel
 			// 
-			this.zule2.Location = new System.Drawing.Point(69, 171);
-			this.zule2.Name = "zule2";
-			this.zule2.Size = new System.Drawing.Size(148, 20);
-			this.zule2.Text = "File System Filter Cache";
+			this.filterCacheLabel.Location = new System.Drawing.Point(69, 171);
+			this.filterCacheLabel.Name = "filterCacheLabel";
+			this.filterCacheLabel.Size = new System.Drawing.Size(148, 20);
+			this.filterCacheLabel.Text = "File System Filter Cache";
 			// 
-			// zule1
+			// fatfsCacheLabel
 			// 
-			this.zule1.Location = new System.Drawing.Point(69, 123);
-			this.zule1.Name = "zule1";
-			this.zule1.Size = new System.Drawing.Size(100, 20);
-			this.zule1.Text = "FATFS Cache";
+			this.fatfsCacheLabel.Location = new System.Drawing.Point(69, 123);
+			this.fatfsCacheLabel.Name = "fatfsCacheLabel";
+			this.fatfsCacheLabel.Size = new System.Drawing.Size(100, 20);
+			this.fatfsCacheLabel.Text = "FATFS Cache";
 			// 
-			// zule0
+			// glyphCacheLabel
 			// 
-			this.zule0.Location = new System.Drawing.Point(69, 40);
-			this.zule0.Name = "zule0";
-			this.zule0.Size = new System.Drawing.Size(100, 20);
-			this.zule0.Text = "Glyph Cache";
+			this.glyphCacheLabel.Location = new System.Drawing.Point(69, 40);
+			this.glyphCacheLabel.Name = "glyphCacheLabel";
+			this.glyphCacheLabel.Size = new System.Drawing.Size(100, 20);
+			this.glyphCacheLabel.Text = "Glyph Cache";
 			// 
 			// comboBox3
 			// 

@@ -611,7 +611,6 @@ namespace WMRom_Customizer
 			    // never created here.
 			    if (skGoogle.GetValue("searchURL") != null)
 			    {
-			        string checkURLGoogle = skGoogle.GetValue("searchURL").ToString();
 			        if (GoogleCB.Checked)
 			        {
 			            skGoogle.SetValue("searchURL", @"http://www.google.com/pda?hl=en&q=", RegistryValueKind.String);
@@ -774,7 +773,6 @@ namespace WMRom_Customizer
 			if((rkKB.OpenSubKey("Software\\OEM\\Qwerty",true))!=null)
 			{
 				RegistryKey skKB = rkKB.OpenSubKey("Software\\OEM\\Qwerty",true);
-				string checkValue = skKB.GetValue("Layout", "").ToString();
 				if (KBLayoutComboBox.Text == "Cingular")
 				{
 					skKB.SetValue("Layout", 263177, RegistryValueKind.DWord);
@@ -890,7 +888,7 @@ namespace WMRom_Customizer
 			//BT Naming
 			RegistryKey rkBTName = Registry.CurrentUser;
 			RegistryKey skBTName = rkBTName.OpenSubKey("Software\\Microsoft\\Bluetooth\\Settings",true);
-			skBTName.SetValue("LocalName", textBox4.Text.ToString(),RegistryValueKind.String);
+			skBTName.SetValue("LocalName", textBox4.Text,RegistryValueKind.String);
 			// OBEX
 			RegistryKey rkOBEX = Registry.LocalMachine;
 			RegistryKey skOBEX = rkOBEX.OpenSubKey("Software\\Microsoft\\Obex", true);
