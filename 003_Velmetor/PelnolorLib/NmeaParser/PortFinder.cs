@@ -6,7 +6,7 @@ namespace NmeaParser
 	/// <summary>Finds the serial port a GPS receiver talks NMEA on.</summary>
 	public class PortFinder
 	{
-		public delegate void TryingPortEventHandler(string portName, int num);
+		public delegate void TryingPortEventHandler(string portName, int attempt);
 
 		/// <summary>Raised (on the searching thread) before each port is tried.</summary>
 		public event TryingPortEventHandler OnTryingPort;
