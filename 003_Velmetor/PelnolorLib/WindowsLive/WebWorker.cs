@@ -46,7 +46,7 @@ namespace PelnolorLib.WindowsLive
 		public void Start()
 		{
 			Abort();
-			int me = ++run;
+			int thisRun = ++run;
 			busy = true;
 			done = false;
 			context = SynchronizationContext.Current;
@@ -65,7 +65,7 @@ namespace PelnolorLib.WindowsLive
 				{
 					error = e;
 				}
-				Post(delegate { Finish(me, answer, error); });
+				Post(delegate { Finish(thisRun, answer, error); });
 			});
 			thread.IsBackground = true;
 			thread.Start();
@@ -88,9 +88,9 @@ namespace PelnolorLib.WindowsLive
 			request = null;
 		}
 
-		private void Finish(int me, XmlDocument answer, Exception error)
+		private void Finish(int thisRun, XmlDocument answer, Exception error)
 		{
-			if (me != run)
+			if (thisRun != run)
 				return;
 			busy = false;
 			request = null;
