@@ -117,7 +117,7 @@ namespace Velmetor
 		private MenuItem cancelDebugMenuItem;
 		private MenuItem menuItem1;
 		private MenuItem menuItem4;
-        private MenuItem dashPearVisible;
+        private MenuItem appearVisibleMenuItem;
 		private MenuItem startStopToggleMenuItem;
         
 		[DllImport("coredll.dll")]
@@ -882,7 +882,7 @@ namespace Velmetor
             this.menuItem1 = new System.Windows.Forms.MenuItem();
             this.toolsMenu = new System.Windows.Forms.MenuItem();
             this.mapMenuItem = new System.Windows.Forms.MenuItem();
-            this.dashPearVisible = new System.Windows.Forms.MenuItem();
+            this.appearVisibleMenuItem = new System.Windows.Forms.MenuItem();
             this.syncMenuItem = new System.Windows.Forms.MenuItem();
             this.menuItem2 = new System.Windows.Forms.MenuItem();
             this.optionsSPMenuItem = new System.Windows.Forms.MenuItem();
@@ -942,7 +942,7 @@ namespace Velmetor
             // toolsMenu
             // 
             this.toolsMenu.MenuItems.Add(this.mapMenuItem);
-            this.toolsMenu.MenuItems.Add(this.dashPearVisible);
+            this.toolsMenu.MenuItems.Add(this.appearVisibleMenuItem);
             this.toolsMenu.MenuItems.Add(this.syncMenuItem);
             this.toolsMenu.MenuItems.Add(this.menuItem2);
             this.toolsMenu.MenuItems.Add(this.optionsSPMenuItem);
@@ -960,10 +960,10 @@ namespace Velmetor
             this.mapMenuItem.Text = "Go To Map";
             this.mapMenuItem.Click += new System.EventHandler(this.mapMenuItem_Click);
             // 
-            // dashPearVisible
+            // appearVisibleMenuItem
             // 
-            this.dashPearVisible.Text = "Appear Visible";
-            this.dashPearVisible.Click += new System.EventHandler(this.menuItem5_Click);
+            this.appearVisibleMenuItem.Text = "Appear Visible";
+            this.appearVisibleMenuItem.Click += new System.EventHandler(this.appearVisibleMenuItem_Click);
             // 
             // syncMenuItem
             // 
@@ -2289,18 +2289,18 @@ namespace Velmetor
 
 		
 		//dash options on/off for sending location
-		private void menuItem5_Click(object sender, EventArgs e)
+		private void appearVisibleMenuItem_Click(object sender, EventArgs e)
 		{
 			velmetorAPI.Settings.LocationTrackingEnabled = !velmetorAPI.Settings.LocationTrackingEnabled;
 			velmetorAPI.Settings.Save();
-			dashPearVisible.Checked = velmetorAPI.Settings.LocationTrackingEnabled;
+			appearVisibleMenuItem.Checked = velmetorAPI.Settings.LocationTrackingEnabled;
 			string status = velmetorAPI.Settings.LocationTrackingEnabled ? "Status: Enabled" : "Status: Disabled";
 			updateTrackerStatusLabel(status);
 		}
 
         public void UpdateApearVisibleButton() 
         {
-            dashPearVisible.Checked = velmetorAPI.Settings.LocationTrackingEnabled;
+            appearVisibleMenuItem.Checked = velmetorAPI.Settings.LocationTrackingEnabled;
         }
 
         private void startStopToggleMenuItem_Click(object sender, EventArgs e)

@@ -100,7 +100,7 @@ namespace Velmetor.Tests
 				if (dash == null || clock.ElapsedMilliseconds < 7000)
 					return false;
 				debug = Settings.Debug;
-				visibleTick = ((MenuItem)Ui.Field(dash, "dashPearVisible")).Checked;
+				visibleTick = ((MenuItem)Ui.Field(dash, "appearVisibleMenuItem")).Checked;
 				Ui.Click(dash.Menu, "Exit");
 				return true;
 			});
