@@ -90,7 +90,7 @@ namespace Velmetor
 		private UpdateSearchWorker currUpdateSearchWorker;
 		private string statusText = "Stopped";
 		private NewVersionUpdateForm nvuf = null;
-		private Bitmap bitmap1;
+		private Bitmap splashBitmap;
 		private bool warmingUp;
 		private bool firstAppear = true;
 		private Label label1;
@@ -534,8 +534,8 @@ namespace Velmetor
 			doAutoStart();
 
 			warmingUp = false;
-			if (bitmap1 != null)
-				bitmap1.Dispose();
+			if (splashBitmap != null)
+				splashBitmap.Dispose();
 
 			// StartOnDash is false after leaving from the map form, so the next launch opens on
 			// the map.
@@ -793,12 +793,12 @@ namespace Velmetor
 			// start.
 			if (!AUTOSTART_ARG && warmingUp)
 			{
-				if (bitmap1 == null)
+				if (splashBitmap == null)
 				{
-					bitmap1 = new Bitmap(this.ClientSize.Width, this.ClientSize.Height);
+					splashBitmap = new Bitmap(this.ClientSize.Width, this.ClientSize.Height);
 				}
 
-				Graphics g = Graphics.FromImage(bitmap1);
+				Graphics g = Graphics.FromImage(splashBitmap);
 
 				g.Clear(Color.White);
 				int progressY = PaintProgressBar(g);
@@ -808,7 +808,7 @@ namespace Velmetor
 
 				g.Dispose();
 
-				args.Graphics.DrawImage(bitmap1, 0, 0);
+				args.Graphics.DrawImage(splashBitmap, 0, 0);
 			}
 		}
 
@@ -2034,15 +2034,15 @@ namespace Velmetor
 				mapForm.Map.Focus();
 		}
 
-		Size size;
+		Size lastClientSize;
 		protected override void OnResize(EventArgs e)
 		{
 			base.OnResize(e);
 			// Layout runs only when the client size actually changes, and never before the
 			// controls exist.
-			if (size != ClientSize)
+			if (lastClientSize != ClientSize)
 			{
-				size = ClientSize;
+				lastClientSize = ClientSize;
 				if (!warmingUp)
 				{
 					resize();
