@@ -285,8 +285,8 @@ namespace Velmetor
 		{
 			// The argument is inverted. The Bluetooth GPS item is enabled only when the reported
 			// GPS availability is false.
-			bool state = !(bool)obj[0];
-			if (state)
+			bool enable = !(bool)obj[0];
+			if (enable)
 			{
 				if (bluetoothGPSMenuItem == null)
 					bluetoothGPSMenuItem = new MenuItem();
@@ -1417,10 +1417,10 @@ namespace Velmetor
 			}
 		}
 
-		private Image ChooseImage(PelnolorLib.ActiveType a)
+		private Image ChooseImage(PelnolorLib.ActiveType activeType)
 		{
 			ArrayList available = velmetorAPI.AvailableOnDevice;
-			switch (a)
+			switch (activeType)
 			{
 			
 				case PelnolorLib.ActiveType.GPS:
@@ -1459,9 +1459,9 @@ namespace Velmetor
 			return null;			
 		}
 
-		private PictureBox GetPictureBox(PelnolorLib.ActiveType a)
+		private PictureBox GetPictureBox(PelnolorLib.ActiveType activeType)
 		{
-			switch (a)
+			switch (activeType)
 			{
 			
 				case PelnolorLib.ActiveType.GPS:
@@ -1622,22 +1622,22 @@ namespace Velmetor
 		}
 		private void invokeChangeStatus(Object[] obj)
 		{
-			string s = null, txt = null, url = null;
+			string message = null, caption = null, url = null;
 
-			s = (string)obj[0];
+			message = (string)obj[0];
 			// One element means a message only and hides the button. Three elements mean message,
 			// caption and URL, and the caption shows the button.
 			if (obj.Length > 1)
 			{
-				txt = (string)obj[1];
+				caption = (string)obj[1];
 				url = (string)obj[2];
 			}
 
-			statusBar.Text = s;
+			statusBar.Text = message;
 
-			if (txt != null)
+			if (caption != null)
 			{
-				statusButton.Text = txt;
+				statusButton.Text = caption;
 				statusButton.URL = url;
 				statusButton.Visible = true;
 			
@@ -1724,9 +1724,9 @@ namespace Velmetor
 
 		private void updateProgressBar(Object[] obj)
 		{
-			int i = (int)obj[0];
+			int value = (int)obj[0];
 
-			velmetorAPI_ProgressBarValue(i);
+			velmetorAPI_ProgressBarValue(value);
 		}
 
 		private void velmetorAPI_ProgressBarValue(int val)
@@ -2324,9 +2324,9 @@ namespace Velmetor
         /// <summary>
         /// Explicit interface members forward to the form's own Invoke, Show and Visible.
         /// </summary>
-        object WakeUpAble.Invoke(System.Delegate a)
+        object WakeUpAble.Invoke(System.Delegate method)
         {
-            return Invoke(a);
+            return Invoke(method);
         }
 
         #endregion
