@@ -173,8 +173,6 @@ namespace Velmetor
 
 		private void Initialise()
 		{
-			Platform platform = VelmetorAPI.Platform;
-
 			Text = "Velmetor";
 			Size = new Size(240, 320);
 			MainMenu m = new MainMenu();
