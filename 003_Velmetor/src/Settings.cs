@@ -101,8 +101,7 @@ namespace Velmetor {
                 try {
                     // The date is written and parsed in the current culture; text that no longer
                     // parses, for example after a locale change, also falls back to one day ago.
-                    DateTime zeit = DateTime.Parse(sZeit);
-                    return zeit;
+                    return DateTime.Parse(sZeit);
                 } catch (Exception) {
                     return (DateTime.Now - new TimeSpan(1, 0, 0, 0));
                 }
@@ -130,8 +129,7 @@ namespace Velmetor {
                 if (sZeit == null) return (DateTime.Now - new TimeSpan(1, 0, 0, 0));
 
                 try {
-                    DateTime zeit = DateTime.Parse(sZeit);
-                    return zeit;
+                    return DateTime.Parse(sZeit);
                 } catch (Exception) {
                     return (DateTime.Now - new TimeSpan(1, 0, 0, 0));
                 }
