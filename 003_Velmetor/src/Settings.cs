@@ -248,11 +248,11 @@ namespace Velmetor {
         //Latitude
         public static double Latitude {
             get {
-                string num = (string)get("Latitude", ("0" + NumberFormatInfo.CurrentInfo.NumberDecimalSeparator + "0"));
+                string text = (string)get("Latitude", ("0" + NumberFormatInfo.CurrentInfo.NumberDecimalSeparator + "0"));
                 try {
                     // Coordinates are written and parsed with the invariant culture, so they
                     // round-trip whatever the device locale; unparsable text reads as 0.
-                    return double.Parse(num, CultureInfo.InvariantCulture);
+                    return double.Parse(text, CultureInfo.InvariantCulture);
                 } catch {
                     return 0;
                 }
@@ -265,9 +265,9 @@ namespace Velmetor {
         //Longitude
         public static double Longitude {
             get {
-                string num = (string)get("Longitude", ("0" + NumberFormatInfo.CurrentInfo.NumberDecimalSeparator + "0"));
+                string text = (string)get("Longitude", ("0" + NumberFormatInfo.CurrentInfo.NumberDecimalSeparator + "0"));
                 try {
-                    return double.Parse(num, CultureInfo.InvariantCulture);
+                    return double.Parse(text, CultureInfo.InvariantCulture);
                 } catch {
                     return 0;
                 }
