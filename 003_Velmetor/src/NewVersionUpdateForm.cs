@@ -71,8 +71,8 @@ namespace Velmetor
                     Settings.CheckForNewVersionAtStartup = true;
                     // Any other entry must begin with a day count: "7 days" gives 7. Text without
                     // a leading number throws FormatException.
-                    string[] Numbers = menuItem.Text.Split(' ');
-                    int numDays = int.Parse(Numbers[0]);
+                    string[] words = menuItem.Text.Split(' ');
+                    int numDays = int.Parse(words[0]);
                     Settings.NextVersionCheckDate = DateTime.Now + new TimeSpan(numDays, 0, 0, 0);
                     break;
             }
