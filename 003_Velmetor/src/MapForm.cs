@@ -183,7 +183,7 @@ namespace Velmetor
             double latitude = Settings.Latitude;
             double longitude = Settings.Longitude;
 
-            int maxCacheBytes = ((int)Settings.TileCacheMB)*100;
+            int maxCacheBytes = Settings.TileCacheMB*100;
             string cachePath = Settings.TileCacheLocation;
             bool drawTopTiles = Settings.SaveTopTiles;
 
@@ -454,13 +454,13 @@ namespace Velmetor
             {
                 // The point's ID is used as an index into searchResults. ShowSearchResults assigns
                 // IDs 0..n-1 in list order, so the two must stay in step.
-                PelnolorLib.WindowsLive.Result res = (PelnolorLib.WindowsLive.Result)this.searchResults[((GeoShape)g).getID()];
+                PelnolorLib.WindowsLive.Result res = (PelnolorLib.WindowsLive.Result)this.searchResults[g.getID()];
                 this.firstLabel.Text = res.Title;
                 this.secondLabel.Text = res.Phone;
                 this.thirdLabel.Text = res.Address.AddressLine + ", " + res.Address.PostalCode;
                 // IDs start at 0, so 1 is added for display. For example, ID 0 of 10 results shows
                 // "1/10".
-                this.topRightLabel.Text = (((GeoShape)g).getID() + 1) + "/" + this.searchResults.Count;
+                this.topRightLabel.Text = (g.getID() + 1) + "/" + this.searchResults.Count;
                 // A radius under 10 is shown with two decimals, for example "3.50M". From 10 up it
                 // is shown with digit grouping, for example 1234 gives "1,234M".
                 string str = (res.Location.Radius < 10) ? string.Format("{0:f}", res.Location.Radius) + "M" : String.Format("{0:0,0}", res.Location.Radius) + "M";
@@ -468,7 +468,7 @@ namespace Velmetor
             }
             else if (msr.Layer == buddyLayer)
             {
-                int inx = ((GeoShape)g).getID();
+                int inx = g.getID();
                 UserInfo ui = null;
 
                 // This is a linear reverse lookup from point ID to username. If no entry matches,
@@ -485,7 +485,7 @@ namespace Velmetor
                 if (ui != null)
                 {
                     this.firstLabel.Text = ui.UserName;
-                    this.topRightLabel.Text = (((GeoShape)g).getID() + 1) + "/" + this.buddyResults.Count;
+                    this.topRightLabel.Text = (g.getID() + 1) + "/" + this.buddyResults.Count;
                     string str = (ui.Radius < 10) ? string.Format("{0:f}", ui.Radius) + "M" : 
 String.Format("{0:0,0}", ui.Radius) + "M";
                     this.topRightSecondLabel.Text = str;
@@ -649,7 +649,7 @@ String.Format("{0:0,0}", ui.Radius) + "M";
                 s.y = map.Height / 2;
                 s.dwFlags = PelnolorLib.Helpers.Native.SHRG_RETURNCMD;
 
-                int res = (int)PelnolorLib.Helpers.Native.SHRecognizeGesture(s);
+                int res = PelnolorLib.Helpers.Native.SHRecognizeGesture(s);
 
                     if (res == PelnolorLib.Helpers.Native.GN_CONTEXTMENU)
                     {
@@ -822,7 +822,7 @@ String.Format("{0:0,0}", ui.Radius) + "M";
             {
                 // The corners are converted from screen pixels to longitude/latitude, so
                 // Map.Search gets a geographic polygon.
-                gp.addPoint((double)this.map.XToLongitude(p.X), (double)this.map.YToLatitude(p.Y));
+                gp.addPoint(this.map.XToLongitude(p.X), this.map.YToLatitude(p.Y));
 
             }
             return gp;
