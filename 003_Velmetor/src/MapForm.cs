@@ -795,24 +795,23 @@ String.Format("{0:0,0}", ui.Radius) + "M";
             int dh = map.Height / 4 + 1;
 
             int xt = X, yt = Y;
-            int xm = 0, xb = 0;
-            int yl = 0, yr = 0;
+            int ym = 0, yb = 0;
+            int xl = 0, xr = 0;
             switch (dir)
             {
                 // Each case builds a triangle with its apex one pixel from the centre towards the
                 // chosen side. The other two corners sit a quarter-screen plus one pixel out on
-                // that side. Here xm and xb hold Y values and yl and yr hold X values, since the
-                // points are built as (yl, xm) and (yr, xb). On the 240x266 designer size, dw = 61
-                // and dh = 67. North from (120,133) then gives (120,134), (59,66) and (181,66).
-                case CompassDirection.North: yt++; xm = Y - dh; xb = Y - dh; yl = X - dw; yr = X + dw; break;
-                case CompassDirection.East: xt--; xm = Y - dh; xb = Y + dh; yl = X + dw; yr = yl; break;
-                case CompassDirection.South: yt--; xm = Y + dh; xb = xm; yl = X + dw; yr = X - dw; break;
-                case CompassDirection.West: xt++; xm = Y + dh; xb = Y - dh; yl = X - dw; yr = yl; break;
+                // that side. On the 240x266 designer size, dw = 61 and dh = 67. North from (120,133)
+                // then gives (120,134), (59,66) and (181,66).
+                case CompassDirection.North: yt++; ym = Y - dh; yb = Y - dh; xl = X - dw; xr = X + dw; break;
+                case CompassDirection.East: xt--; ym = Y - dh; yb = Y + dh; xl = X + dw; xr = xl; break;
+                case CompassDirection.South: yt--; ym = Y + dh; yb = ym; xl = X + dw; xr = X - dw; break;
+                case CompassDirection.West: xt++; ym = Y + dh; yb = Y - dh; xl = X - dw; xr = xl; break;
             }
 
             points[0] = new Point(xt, yt);
-            points[1] = new Point(yl, xm);
-            points[2] = new Point(yr, xb);
+            points[1] = new Point(xl, ym);
+            points[2] = new Point(xr, yb);
             // The last point repeats the apex so the polygon is closed.
             points[3] = new Point(xt, yt);
 
