@@ -183,11 +183,11 @@ namespace Velmetor
             double latitude = Settings.Latitude;
             double longitude = Settings.Longitude;
 
-            int maxCacheBytes = Settings.TileCacheMB*100;
+            int maxCachedFiles = Settings.TileCacheMB*100;
             string cachePath = Settings.TileCacheLocation;
             bool drawTopTiles = Settings.SaveTopTiles;
 
-            map = new PelnolorLib.Mapping.Map(this.Size.Width,this.Size.Height,latitude, longitude, zoom, maxCacheBytes, cachePath, drawTopTiles, PelnolorLib.Mapping.Map.GetMapStyleFromIndex(Settings.MapStyle));
+            map = new PelnolorLib.Mapping.Map(this.Size.Width,this.Size.Height,latitude, longitude, zoom, maxCachedFiles, cachePath, drawTopTiles, PelnolorLib.Mapping.Map.GetMapStyleFromIndex(Settings.MapStyle));
             map.pin = new PelnolorLib.Mapping.PushPin("", "", "", 55.865674380489, -4.28421871171383);
             this.Controls.Add(this.map);
             #endregion
@@ -463,19 +463,19 @@ namespace Velmetor
                 this.topRightLabel.Text = (g.getID() + 1) + "/" + this.searchResults.Count;
                 // A radius under 10 is shown with two decimals, for example "3.50M". From 10 up it
                 // is shown with digit grouping, for example 1234 gives "1,234M".
-                string str = (res.Location.Radius < 10) ? string.Format("{0:f}", res.Location.Radius) + "M" : String.Format("{0:0,0}", res.Location.Radius) + "M";
-                this.topRightSecondLabel.Text = str;
+                string radius = (res.Location.Radius < 10) ? string.Format("{0:f}", res.Location.Radius) + "M" : String.Format("{0:0,0}", res.Location.Radius) + "M";
+                this.topRightSecondLabel.Text = radius;
             }
             else if (msr.Layer == buddyLayer)
             {
-                int inx = g.getID();
+                int id = g.getID();
                 UserInfo ui = null;
 
                 // This is a linear reverse lookup from point ID to username. If no entry matches,
                 // ui stays null and the labels stay blank.
                 foreach (string s in geoPointHashtable.Keys)
                 {
-                    if ((int)geoPointHashtable[s] == inx)
+                    if ((int)geoPointHashtable[s] == id)
                     {
                         ui = (UserInfo)this.buddyResults[s];
                         break;
@@ -486,9 +486,9 @@ namespace Velmetor
                 {
                     this.firstLabel.Text = ui.UserName;
                     this.topRightLabel.Text = (g.getID() + 1) + "/" + this.buddyResults.Count;
-                    string str = (ui.Radius < 10) ? string.Format("{0:f}", ui.Radius) + "M" : 
+                    string radius = (ui.Radius < 10) ? string.Format("{0:f}", ui.Radius) + "M" : 
 String.Format("{0:0,0}", ui.Radius) + "M";
-                    this.topRightSecondLabel.Text = str;
+                    this.topRightSecondLabel.Text = radius;
                     this.secondLabel.Text = new DateTime(ui.Location.TimeTicks).ToString("yyyy-MM-dd HH:mm:ss");
                     this.thirdLabel.Text = ui.PhoneNumber;
                 }
@@ -1398,12 +1398,12 @@ String.Format("{0:0,0}", ui.Radius) + "M";
             // New buddies' point IDs continue from the current number of buddies; a buddy already
             // shown keeps its ID. The ID is stored in geoPointHashtable and set on the point, so
             // selection can map back to a username.
-            int num = this.buddyResults.Count;
+            int nextId = this.buddyResults.Count;
 
             // Loop through the new results
             for (int i = 0; i < results.Length; i++)
             {
-                int id = num;
+                int id = nextId;
                 // If the results are for a buddy that is already on the map, firstly remove it..
                 if (this.geoPointHashtable.ContainsKey(results[i].UserName))
                 {
@@ -1423,16 +1423,16 @@ String.Format("{0:0,0}", ui.Radius) + "M";
 
                 this.buddyLayer.addGeoPoint(point);
                 this.buddyResults.Add(results[i].UserName, results[i]);
-                // The ID is set after the point is added; a new buddy advances num for the next one.
+                // The ID is set after the point is added; a new buddy advances nextId for the next one.
                 point.setID(id);
-                if (id == num)
-                    num++;
+                if (id == nextId)
+                    nextId++;
             }
 
             MapMode = MapMode.Browse;
 
             // The layer is only forced visible when at least one buddy is known.
-            if (num > 0)
+            if (nextId > 0)
             {
                 buddyLayer.Visible = true;
             }
@@ -1458,13 +1458,13 @@ String.Format("{0:0,0}", ui.Radius) + "M";
             // Showing new results always turns the search layer on and ticks its menu item.
             searchLayer.Visible = viewSearchMenuItem.Checked = true;
 
-            int num = 0;
+            int index = 0;
             foreach (PelnolorLib.WindowsLive.Result r in results)
             {
                 // Each result's list index becomes its point ID, and Selected reads searchResults
                 // by that ID.
-                this.searchLayer.addGeoPoint(new GeoPoint(num, r.Location.Longitude, r.Location.Latitude));
-                num++;
+                this.searchLayer.addGeoPoint(new GeoPoint(index, r.Location.Longitude, r.Location.Latitude));
+                index++;
             }
 
             MapMode = MapMode.Browse;
@@ -1759,9 +1759,9 @@ String.Format("{0:0,0}", ui.Radius) + "M";
 
                 GeoPoint mapPoint = map.CenterGeoPoint;
 
-                Hashtable hashtable1=this.api.CellTowersFromScan;
-                Hashtable hashtable2=this.api.AccessPointsFromScan;
-                Hashtable mergedResults = PelnolorLib.Helpers.Tools.MergeNew(hashtable1,hashtable2);
+                Hashtable cellTowers=this.api.CellTowersFromScan;
+                Hashtable accessPoints=this.api.AccessPointsFromScan;
+                Hashtable mergedResults = PelnolorLib.Helpers.Tools.MergeNew(cellTowers,accessPoints);
 
                 // The map centre is reported as the true position, with a radius of 5.
                 debugReporter.SetDebugInfo(mergedResults, new Location(mapPoint.Longitude, mapPoint.Latitude, 5));
@@ -1807,8 +1807,8 @@ String.Format("{0:0,0}", ui.Radius) + "M";
             // The argument is inverted on entry. A false argument re-creates the item if needed,
             // then enables it and re-labels it. A true argument disables it and removes it from
             // menuItem1.
-            bool availale = !(bool)obj[0];
-            if (availale)
+            bool unavailable = !(bool)obj[0];
+            if (unavailable)
             {
                 if (this.bluetoothGPSMenuItem == null)
                 {
