@@ -221,12 +221,12 @@ namespace Velmetor
 		{
 			if (resultsListView.SelectedIndices.Count > 0)
 			{
-				BuddyListViewItem i = (BuddyListViewItem)resultsListView.Items[resultsListView.SelectedIndices[0]];
-				if (i.userInfo == null)
+				BuddyListViewItem item = (BuddyListViewItem)resultsListView.Items[resultsListView.SelectedIndices[0]];
+				if (item.userInfo == null)
 				{
 					return null;
 				}
-				return i;
+				return item;
 			}
 			else
 			{
@@ -257,22 +257,22 @@ namespace Velmetor
 
 		private void callMenuItem_Click(object sender, System.EventArgs e)
 		{
-			BuddyListViewItem i = SelectedItem();
-			if (i == null)
+			BuddyListViewItem item = SelectedItem();
+			if (item == null)
 				return;
 			Microsoft.WindowsMobile.Telephony.Phone ph = new Microsoft.WindowsMobile.Telephony.Phone();
-			ph.Talk(i.userInfo.PhoneNumber);
+			ph.Talk(item.userInfo.PhoneNumber);
 		}
 
 		private void resultsListView_SelectedIndexChanged(object sender, System.EventArgs e)
 		{
-			BuddyListViewItem i = SelectedItem();
-			if (i != null)
+			BuddyListViewItem item = SelectedItem();
+			if (item != null)
 			{
 				// Call is enabled only for a non-empty phone number; the items keep their old
 				// state when the selection clears.
-				callMenuItem.Enabled = (i.userInfo.PhoneNumber != null && i.userInfo.PhoneNumber != "");
-				findContactMenuItem.Enabled = ((i.userInfo.PhoneNumber != null && i.userInfo.PhoneNumber != "") || i.userInfo.Email != null);
+				callMenuItem.Enabled = (item.userInfo.PhoneNumber != null && item.userInfo.PhoneNumber != "");
+				findContactMenuItem.Enabled = ((item.userInfo.PhoneNumber != null && item.userInfo.PhoneNumber != "") || item.userInfo.Email != null);
 			}
 		}
 	}
