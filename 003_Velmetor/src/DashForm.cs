@@ -283,8 +283,8 @@ namespace Velmetor
 		{
 			// The argument is inverted. The Bluetooth GPS item is enabled only when the reported
 			// GPS availability is false.
-			bool enable = !(bool)obj[0];
-			if (enable)
+			bool unavailable = !(bool)obj[0];
+			if (unavailable)
 			{
 				if (bluetoothGPSMenuItem == null)
 					bluetoothGPSMenuItem = new MenuItem();
