@@ -19,7 +19,7 @@ namespace Velmetor.Wizard
         /// Only Back and Finish set this. OnClosing cancels every other close, so the page can be
         /// left only through the menu.
         /// </summary>
-        private bool reallclose;
+        private bool reallyClose;
         private PelnolorLib.VelmetorAPI api;
 
         /// <summary>
@@ -128,21 +128,21 @@ namespace Velmetor.Wizard
         {
             // WizardOption is set before Close, so it is ready when the caller resumes.
             WizardOption = WizardOption.Back;
-            reallclose = true;
+            reallyClose = true;
             this.Close();
         }
 
         private void finishMenuItem_Click(object sender, System.EventArgs e)
         {
             WizardOption = WizardOption.Next;
-            reallclose = true;
+            reallyClose = true;
             this.Close();
         }
 
         protected override void OnClosing(CancelEventArgs e)
         {
             // Cancel is set before base.OnClosing, so Closing handlers see the decision.
-            e.Cancel = !reallclose;
+            e.Cancel = !reallyClose;
             base.OnClosing(e);                        
         }
 
