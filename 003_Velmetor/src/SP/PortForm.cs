@@ -185,7 +185,7 @@ namespace Velmetor.SP
 			this.baudLabel.Name = "baudLabel";
 			this.baudLabel.Size = new System.Drawing.Size(170, 18);
 			this.baudLabel.Text = "GPS Baud Rate:";
-			this.baudLabel.ParentChanged += new System.EventHandler(this.label3_ParentChanged);
+			this.baudLabel.ParentChanged += new System.EventHandler(this.baudLabel_ParentChanged);
 			// 
 			// label2
 			// 
@@ -340,7 +340,7 @@ namespace Velmetor.SP
 	
 		}
 
-		private void label3_ParentChanged(object sender, System.EventArgs e)
+		private void baudLabel_ParentChanged(object sender, System.EventArgs e)
 		{
 	
 		}
