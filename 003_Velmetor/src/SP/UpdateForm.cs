@@ -30,7 +30,7 @@ namespace Velmetor.SP {
 		}
 
 		protected override void OnLoad(EventArgs e) {
-			// Checking the box here raises CheckStateChanged, so opening the form with the setting
+			// Checking the box here raises CheckedChanged, so opening the form with the setting
 			// on also moves NextVersionCheckDate back a day.
 			checkOnStartCheckbox.Checked = Settings.CheckForNewVersionAtStartup;
 			base.OnLoad(e);
@@ -81,7 +81,7 @@ namespace Velmetor.SP {
 			this.checkOnStartCheckbox.TabIndex = 0;
 			this.checkOnStartCheckbox.Text = "Check for updates on start";
 			// CheckedChanged: raised when Checked is set, as OnLoad relies on (Mono raises no CheckStateChanged then).
-			this.checkOnStartCheckbox.CheckedChanged += new System.EventHandler(this.checkOnStartCheckbox_CheckStateChanged);
+			this.checkOnStartCheckbox.CheckedChanged += new System.EventHandler(this.checkOnStartCheckbox_CheckedChanged);
 
 			// 
 			// UpdateForm
@@ -109,7 +109,7 @@ namespace Velmetor.SP {
 			this.Close();
 		}
 
-		private void checkOnStartCheckbox_CheckStateChanged(object sender, System.EventArgs e) {
+		private void checkOnStartCheckbox_CheckedChanged(object sender, System.EventArgs e) {
 			// Any toggle makes a version check due immediately, by dating the next check one day
 			// ago.
 			Settings.NextVersionCheckDate = DateTime.Now - new TimeSpan(1, 0, 0, 0);
