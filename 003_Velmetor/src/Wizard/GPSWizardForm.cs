@@ -100,7 +100,7 @@ namespace Velmetor.Wizard
 				new object[] {finder.GetPort(btports)});
 		}
 
-		private void discoveryComplete(object[] obj)
+		private void discoveryComplete(object[] args)
 		{
 			invoker.Invoke(new MethodCallInvoker(updateStatusLabel),
 				new object[] {"Finished"});
@@ -108,7 +108,7 @@ namespace Velmetor.Wizard
 			// Fills the bar, whose Maximum is 10.
 			invoker.Invoke(new MethodCallInvoker(updateProgressBar),
 				new object[] {10});
-			int port = (int)obj[0];
+			int port = (int)args[0];
 			if (port == -1)
 			{
 				Discovered = false;
@@ -264,26 +264,26 @@ namespace Velmetor.Wizard
 
 		#region NmeaParser event handlers
 
-		private void finder_OnTryingPort(string portName, int num)
+		private void finder_OnTryingPort(string portName, int attempt)
 		{
 			invoker.Invoke(new MethodCallInvoker(updateStatusLabel),
 				new object[] {"Trying " + portName + "..."});
 			
 			invoker.Invoke(new MethodCallInvoker(updateProgressBar),
-				new object[] {num});
+				new object[] {attempt});
 		}		
 		#endregion
 
 		#region Callback methods
 
-		private void updateProgressBar(object[] obj)
+		private void updateProgressBar(object[] args)
 		{
-			this.progressBar1.Value = (int)obj[0];
+			this.progressBar1.Value = (int)args[0];
 		}
 
-		private void updateStatusLabel(object[] obj)
+		private void updateStatusLabel(object[] args)
 		{	
-			this.statusLabel.Text = (string)obj[0];
+			this.statusLabel.Text = (string)args[0];
 		}
 
 		#endregion
