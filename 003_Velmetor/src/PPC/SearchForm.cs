@@ -63,9 +63,9 @@ namespace Velmetor.PPC
 				this.Controls.Add(searchButton);
 
 				resultsListBox.Width = this.Width;
-				int newWidth = 14;
+				int dropDownButtonWidth = 14;
 				searchTextBox.Bounds = searchCombBox.Bounds;
-				searchTextBox.Width =  searchTextBox.Width - newWidth;
+				searchTextBox.Width =  searchTextBox.Width - dropDownButtonWidth;
 			}
 			else
 			{
@@ -148,14 +148,14 @@ namespace Velmetor.PPC
 			double lon = gp.Longitude;
 
 			// Fixed radius handed to LiveSearcher with the map centre.
-			double tmpRad = 10;
+			double radius = 10;
 
 			if (searchButton != null)
 				searchButton.Text = "Cancel";
 			searchMenuItem.Text = "Cancel Search";
 			this.Text = "Velmetor - Searching...";
 
-			liveSearcher.SetSearch(what, lat, lon, tmpRad);
+			liveSearcher.SetSearch(what, lat, lon, radius);
 			liveSearcher.Start();
 		}
 
@@ -404,11 +404,11 @@ namespace Velmetor.PPC
 
 			// Removes a case-insensitive duplicate so a repeated query moves to the top instead of
 			// appearing twice.
-			foreach (string it in searchCombBox.Items)
+			foreach (string entry in searchCombBox.Items)
 			{
-				if (it.ToLower() == searchTextBox.Text.ToLower())
+				if (entry.ToLower() == searchTextBox.Text.ToLower())
 				{
-					searchCombBox.Items.Remove(it);
+					searchCombBox.Items.Remove(entry);
 					break;
 				}
 			}
@@ -420,9 +420,9 @@ namespace Velmetor.PPC
 			
 			// Rewrites the whole history file, newest first, before the search starts.
 			StreamWriter sw = new StreamWriter(DashForm.startDir + "\\hist.hst", false);
-			foreach (string i in searchCombBox.Items)
+			foreach (string entry in searchCombBox.Items)
 			{
-				sw.WriteLine((string)i);
+				sw.WriteLine((string)entry);
 			}
 			sw.Close();
 
