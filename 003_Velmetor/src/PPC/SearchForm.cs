@@ -422,7 +422,7 @@ namespace Velmetor.PPC
 			StreamWriter sw = new StreamWriter(DashForm.startDir + "\\hist.hst", false);
 			foreach (string entry in searchCombBox.Items)
 			{
-				sw.WriteLine((string)entry);
+				sw.WriteLine(entry);
 			}
 			sw.Close();
 
