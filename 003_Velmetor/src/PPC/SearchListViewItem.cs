@@ -10,9 +10,9 @@ namespace Velmetor.PPC
 	{
 		public Result Result = null;
  
-		public SearchListViewItem(string s, Result r) : base(s)
+		public SearchListViewItem(string text, Result result) : base(text)
 		{
-			Result = r;
+			Result = result;
 		}
 
 		

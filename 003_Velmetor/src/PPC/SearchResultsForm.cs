@@ -56,13 +56,13 @@ namespace Velmetor.PPC
             if (liveSearcher.Results.Count > 0)
             {
                 string distanceString;
-                foreach (Result m in liveSearcher.Results)
+                foreach (Result result in liveSearcher.Results)
                 {
                     // "{0:N}" adds group separators and two decimals, so 1234.5 becomes
                     // "1,234.50". The separators depend on the current culture.
-                    distanceString = String.Format("{0:N}", m.Location.Radius);
+                    distanceString = String.Format("{0:N}", result.Location.Radius);
 
-                    resultsListBox.Items.Add(distanceString + "M , " + m.Title + " - " + m.Phone);
+                    resultsListBox.Items.Add(distanceString + "M , " + result.Title + " - " + result.Phone);
                 }
             }
             else
