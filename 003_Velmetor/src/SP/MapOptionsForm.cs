@@ -160,7 +160,7 @@ namespace Velmetor.SP
 			}
 			if (loc != null && loc != "")
 			{
-				if (loc == "\\program files\\velmetor\\temp" || loc == "\\program files\\velmetor\\temp")
+				if (loc == "\\program files\\velmetor\\temp")
 				{
 					locationComboBox.SelectedIndex = 0;
 					return;
@@ -205,10 +205,10 @@ namespace Velmetor.SP
 			{
 				string[] cardDirs = Tools.GetStorageCardDirectories();
 				string dir = cardDirs[locationComboBox.SelectedIndex - 1].ToLower();
-				if (cacheLoc != dir.ToLower() + "\\program files\\velmetor\\temp")
+				if (cacheLoc != dir + "\\program files\\velmetor\\temp")
 				{
 					oldCacheLoc = cacheLoc;
-					newCacheLoc = dir.ToLower() + "\\program files\\velmetor\\temp";
+					newCacheLoc = dir + "\\program files\\velmetor\\temp";
 				}
 			}
 			// The setting is written before asking, so Cancel must restore the old value.
