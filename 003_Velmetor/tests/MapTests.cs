@@ -3,7 +3,6 @@ using System.ComponentModel;
 using System.Drawing;
 using System.IO;
 using System.Linq;
-using System.Reflection;
 using System.Threading;
 using System.Windows.Forms;
 using Microsoft.Win32;
@@ -19,10 +18,8 @@ namespace Velmetor.Tests
 	public class MapTests
 	{
 		const double Lat = 55.8612, Lon = -4.2502;
-		const BindingFlags Any = BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Instance;
 		VelmetorAPI api;
 
-		static object Call(object o, string name, params object[] args) { return o.GetType().GetMethod(name, Any).Invoke(o, args); }
 		static string[] Tiles()
 		{
 			string log = Path.Combine(ServerFixture.LogDir, "tiles.log");
@@ -35,7 +32,7 @@ namespace Velmetor.Tests
 			using (Bitmap b = new Bitmap(map.Width, map.Height))
 			{
 				using (Graphics g = Graphics.FromImage(b))
-					Call(map, "OnPaint", new PaintEventArgs(g, map.ClientRectangle));
+					Ui.Call(map, "OnPaint", new PaintEventArgs(g, map.ClientRectangle));
 				return new[] { b.GetPixel(1, 1), b.GetPixel(map.Width - 2, map.Height - 2), b.GetPixel(map.Width / 2, map.Height / 2) }
 					.All(c => c.ToArgb() != map.BackColor.ToArgb());
 			}
@@ -55,17 +52,17 @@ namespace Velmetor.Tests
 
 		static void Drag(Map map, int dx, int dy)
 		{
-			Call(map, "OnMouseDown", new MouseEventArgs(MouseButtons.Left, 1, 100, 100, 0));
-			Call(map, "OnMouseMove", new MouseEventArgs(MouseButtons.Left, 0, 100 + dx, 100 + dy, 0));
-			Call(map, "OnMouseUp", new MouseEventArgs(MouseButtons.Left, 1, 100 + dx, 100 + dy, 0));
+			Ui.Call(map, "OnMouseDown", new MouseEventArgs(MouseButtons.Left, 1, 100, 100, 0));
+			Ui.Call(map, "OnMouseMove", new MouseEventArgs(MouseButtons.Left, 0, 100 + dx, 100 + dy, 0));
+			Ui.Call(map, "OnMouseUp", new MouseEventArgs(MouseButtons.Left, 1, 100 + dx, 100 + dy, 0));
 		}
 
 		static void Tap(Map map, double lon, double lat)
 		{
 			int x = Enumerable.Range(0, map.Width).OrderBy(i => Math.Abs(map.XToLongitude(i) - lon)).First();
 			int y = Enumerable.Range(0, map.Height).OrderBy(i => Math.Abs(map.YToLatitude(i) - lat)).First();
-			Call(map, "OnMouseDown", new MouseEventArgs(MouseButtons.Left, 1, x, y, 0));
-			Call(map, "OnMouseUp", new MouseEventArgs(MouseButtons.Left, 1, x, y, 0));
+			Ui.Call(map, "OnMouseDown", new MouseEventArgs(MouseButtons.Left, 1, x, y, 0));
+			Ui.Call(map, "OnMouseUp", new MouseEventArgs(MouseButtons.Left, 1, x, y, 0));
 		}
 
 		[Test]
@@ -95,8 +92,8 @@ namespace Velmetor.Tests
 			((MenuItem)Ui.Field(form, "zoomOutMenuItem")).PerformClick();
 			Assert.AreEqual(13, form.Map.ZoomLevel);
 			Assert.AreEqual(2 * width, rect[3] - rect[1], 1e-9);
-			Call(Ui.Field(form, "zoomInButton"), "OnClick", EventArgs.Empty);
-			Call(Ui.Field(form, "zoomInButton"), "OnClick", EventArgs.Empty);
+			Ui.Call(Ui.Field(form, "zoomInButton"), "OnClick", EventArgs.Empty);
+			Ui.Call(Ui.Field(form, "zoomInButton"), "OnClick", EventArgs.Empty);
 			Assert.AreEqual(width / 2, rect[3] - rect[1], 1e-9);
 
 			double left = rect[1], top = rect[0];
@@ -104,7 +101,7 @@ namespace Velmetor.Tests
 			Assert.AreEqual(left - 40 * (width / 2) / form.Map.Width, rect[1], 1e-6);
 			Assert.Less(rect[0], top);
 
-			Call(form, "MapForm_Closing", form, new CancelEventArgs());
+			Ui.Call(form, "MapForm_Closing", form, new CancelEventArgs());
 			Assert.AreEqual(15, Settings.Zoom);
 			Assert.AreEqual(form.Map.CenterGeoPoint.Longitude, Settings.Longitude, 1e-9);
 		}
@@ -136,7 +133,7 @@ namespace Velmetor.Tests
 				new UserInfo { UserName = "anna", Location = new Location(Lon - 0.002, Lat, 5) },
 				new UserInfo { UserName = "east", Location = new Location(Lon - 0.0005, Lat + 0.0002, 5) },
 				new UserInfo { UserName = "north", Location = new Location(Lon - 0.0025, Lat + 0.001, 5) } };
-			Call(form, "ShowBuddyResults", new object[] { buddies });
+			Ui.Call(form, "ShowBuddyResults", new object[] { buddies });
 
 			Tap(form.Map, Lon + 0.002, Lat - 0.001);	// nothing there
 			Assert.IsFalse(((Panel)Ui.Field(form, "infoPanel")).Visible);
@@ -152,8 +149,8 @@ namespace Velmetor.Tests
 			Assert.IsNull(search(CompassDirection.West));
 
 			// Each of two buddies shown moves on its own: each marker keeps its own buddy.
-			Call(form, "ShowBuddyResults", new object[] { new[] { buddies[0] } });
-			Call(form, "ShowBuddyResults", new object[] { new[] { buddies[1] } });
+			Ui.Call(form, "ShowBuddyResults", new object[] { new[] { buddies[0] } });
+			Ui.Call(form, "ShowBuddyResults", new object[] { new[] { buddies[1] } });
 			Tap(form.Map, Lon - 0.002, Lat);
 			Assert.AreEqual("anna", ((Label)Ui.Field(form, "firstLabel")).Text);
 			Tap(form.Map, Lon - 0.0005, Lat + 0.0002);
@@ -164,18 +161,18 @@ namespace Velmetor.Tests
 		public void LockOnReturnsToTheArrowAtItsLastFix()
 		{
 			MapForm form = NewMapForm("cache5", 10);
-			Call(form, "VelmetorAPI_LocationUpdated", new Location(Lon, Lat, 5));
+			Ui.Call(form, "VelmetorAPI_LocationUpdated", new Location(Lon, Lat, 5));
 			Assert.AreEqual(16, form.Map.ZoomLevel, "the first fix zooms in");
 			Assert.AreEqual(Lat, form.Map.CenterGeoPoint.Latitude, 1e-9);
 
 			Drag(form.Map, 60, 0);
 			Assert.IsFalse((bool)Ui.Field(form, "locked"));
-			Call(form, "VelmetorAPI_LocationUpdated", new Location(Lon + 0.001, Lat + 0.001, 5));
+			Ui.Call(form, "VelmetorAPI_LocationUpdated", new Location(Lon + 0.001, Lat + 0.001, 5));
 			Arrow arrow = (Arrow)Ui.Field(form, "myArrow");
 			Assert.AreEqual(Lon + 0.001, arrow.GeoPoint.Longitude);
 			Assert.AreNotEqual(Lat + 0.001, form.Map.CenterGeoPoint.Latitude, "unlocked: the map stays");
 
-			Call(Ui.Field(form, "lockOnButton"), "OnClick", EventArgs.Empty);
+			Ui.Call(Ui.Field(form, "lockOnButton"), "OnClick", EventArgs.Empty);
 			Assert.IsTrue((bool)Ui.Field(form, "locked"));
 			Assert.AreEqual(Lon + 0.001, form.Map.CenterGeoPoint.Longitude, 1e-9);
 			Assert.AreEqual(Lat + 0.001, form.Map.CenterGeoPoint.Latitude, 1e-9);
@@ -186,10 +183,10 @@ namespace Velmetor.Tests
 		{
 			MapForm form = NewMapForm("cache6", 10);
 			Velmetor.SP.MapOptionsForm options = new Velmetor.SP.MapOptionsForm(api, form.Map);
-			Call(options, "MapOptionsForm_Load", options, EventArgs.Empty);
+			Ui.Call(options, "MapOptionsForm_Load", options, EventArgs.Empty);
 			((ComboBox)Ui.Field(options, "tileCacheComboBox")).SelectedItem = 5;
 			((CheckBox)Ui.Field(options, "saveTopTilesCheckBox")).Checked = false;
-			Call(options, "MapOptionsForm_Closing", options, new CancelEventArgs());
+			Ui.Call(options, "MapOptionsForm_Closing", options, new CancelEventArgs());
 			Assert.AreEqual(5, Settings.TileCacheMB);
 			Assert.IsFalse(Settings.SaveTopTiles);
 			Assert.AreEqual(500, form.Map.mapTiles.tileCache.MaxCachedFiles);
@@ -206,12 +203,12 @@ namespace Velmetor.Tests
 			try
 			{
 				options = new Velmetor.SP.MapOptionsForm(api, form.Map);
-				Call(options, "MapOptionsForm_Load", options, EventArgs.Empty);
+				Ui.Call(options, "MapOptionsForm_Load", options, EventArgs.Empty);
 				ComboBox location = (ComboBox)Ui.Field(options, "locationComboBox");
 				Assert.AreEqual(0, location.SelectedIndex);
 				location.SelectedItem = "test card";
 				Assert.AreEqual("Copy current cache files to new location?",
-					Ui.Answer(() => Call(options, "MapOptionsForm_Closing", options, new CancelEventArgs()), DialogResult.Yes));
+					Ui.Answer(() => Ui.Call(options, "MapOptionsForm_Closing", options, new CancelEventArgs()), DialogResult.Yes));
 				Assert.AreEqual(3, Settings.TileCacheMB);
 				Assert.AreEqual("\\test card\\program files\\velmetor\\temp", Settings.TileCacheLocation);
 				Assert.IsTrue(File.Exists("/test card/program files/velmetor/temp/t.png"));

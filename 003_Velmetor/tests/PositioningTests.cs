@@ -3,7 +3,6 @@ using System.Collections.Generic;
 using System.Globalization;
 using System.IO;
 using System.Linq;
-using System.Reflection;
 using System.Threading;
 using System.Windows.Forms;
 using NUnit.Framework;
@@ -16,13 +15,12 @@ namespace Velmetor.Tests
 	[TestFixture]
 	public class PositioningTests
 	{
-		const BindingFlags Any = BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Instance;
 		const string BtAddress = "000DB5314F22";
 		VelmetorAPI api;
 		VelmetorAPISettings before;
 		readonly List<Location> fixes = new List<Location>();
 
-		static void Call(object o, string name) { o.GetType().GetMethod(name, Any).Invoke(o, new object[] { null, EventArgs.Empty }); }
+		static void Call(object o, string name) { Ui.Call(o, name, null, EventArgs.Empty); }
 		static string Device(string name) { return Path.Combine(ServerFixture.DeviceDir, name); }
 		static string Log() { string f = Path.Combine(ServerFixture.LogDir, "coredll.log"); return File.Exists(f) ? File.ReadAllText(f) : ""; }
 

@@ -106,6 +106,12 @@ namespace Velmetor.Tests
 			return dash;
 		}
 
+		/// <summary>Calls the object's method of that name, whatever its access.</summary>
+		public static object Call(object o, string name, params object[] args)
+		{
+			return o.GetType().GetMethod(name, BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Instance).Invoke(o, args);
+		}
+
 		public static object Field(object o, string name)
 		{
 			return o.GetType().GetField(name, BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Instance).GetValue(o);

@@ -3,7 +3,6 @@ using System.Collections;
 using System.Collections.Generic;
 using System.IO;
 using System.Linq;
-using System.Reflection;
 using System.Threading;
 using System.Windows.Forms;
 using NUnit.Framework;
@@ -51,8 +50,7 @@ namespace Velmetor.Tests
 		/// <summary>A new fix as the positioning code records it.</summary>
 		static void Fix(VelmetorAPI api, double lat, double lon)
 		{
-			typeof(VelmetorAPI).GetMethod("NewLocation", BindingFlags.NonPublic | BindingFlags.Instance)
-				.Invoke(api, new object[] { new Location(lon, lat, 20), 0.0, "GPS" });
+			Ui.Call(api, "NewLocation", new Location(lon, lat, 20), 0.0, "GPS");
 		}
 
 		/// <summary>Runs a sync to the end and returns the events: started, the progress values, then finished(success).</summary>
@@ -115,8 +113,7 @@ namespace Velmetor.Tests
 			foreach (string frequency in new[] { "", "30" })
 			{
 				((TextBox)Ui.Field(form, "frequencyTextBox")).Text = frequency;
-				string shown = Ui.Answer(() => typeof(PPC.DataSyncConfigForm).GetMethod("saveButton_Click", BindingFlags.NonPublic | BindingFlags.Instance)
-					.Invoke(form, new object[] { null, EventArgs.Empty }), DialogResult.OK);
+				string shown = Ui.Answer(() => Ui.Call(form, "saveButton_Click", null, EventArgs.Empty), DialogResult.OK);
 				if (frequency == "")
 				{
 					Assert.AreEqual("Please enter the number of seconds between location checks.", shown);
